@@ -42,7 +42,8 @@ namespace SOLRIFEN.Helpers.NET
         GetUser,
         GetUserUID,
         AddOwnerRights,
-        RemoveOwnerRights
+        RemoveOwnerRights,
+        CopyFile
     }
 
     /// <summary>
