@@ -342,4 +342,9 @@ Public Class DocumentViewModel
 				RowType = RowTypeEnum.FILES
 		End Select
 	End Sub
+
+	Public Enum RowTypeEnum
+		SERVICE
+		FILES
+	End Enum
 End Class

@@ -18,6 +18,7 @@ Module Functions
             if Config.WorkingMode = 0 Then
                 If new frmLogin().ShowDialog() <> DialogResult.OK then return            
             End If
+            Config.SaveAll()
 
             Application.Run(MainForm)
         Catch NEX as Exception
@@ -86,14 +87,14 @@ Module Functions
         tForm.TM.PrimaryKey = "guid"
         tForm.TM.PrimaryKeyValue = ID
         If ID <> "" Then
-            tForm.TM.Command(TransactionManager.CommandType.Edit)
+            tForm.TM.Command(TransactionManager.CommandType.Command_Select)
         Else
             sVals = New SortedList
             For i = 0 To tObject.Length - 1 Step 2
                 sVals.Add(tObject(i).ToString, tObject(i + 1))
             Next
             tForm.TM.DefaultValues = sVals
-            tForm.TM.Command(TransactionManager.CommandType.Insert)
+            tForm.TM.Command(TransactionManager.CommandType.Command_New)
         End If
 
         If tForm.ShowDialog(ParentForm) = System.Windows.Forms.DialogResult.OK Then
@@ -249,6 +250,7 @@ Module Functions
         Try
             Dim f as New frmSettings
             If f.ShowDialog <> DialogResult.OK then return
+            Config.SaveAll()
             MsgBox("Da bi postavke bile primjenjene, aplikacija će se ugasiti i ponovno pokrenuti.", MsgBoxStyle.Information)
             Application.Restart()
         Catch Ex as Exception

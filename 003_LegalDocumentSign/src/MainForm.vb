@@ -29,7 +29,7 @@ Public Class MainForm
 
             ShowInfo()
 
-            If (Variables.Config.WorkingMode = Variables.WorkingModeType.DatabaseMode) Then
+            If (Variables.Config.WorkingMode = Variables.WorkingModeType.LegalProfessionalMode) Then
 
                 Dim LimitStr As String = ""
                 Dim LimitValue As Integer = Limitator.EditValue
@@ -411,7 +411,7 @@ Public Class MainForm
             GroupList()
             FillGroupsMenu()
 
-            If Variables.Config.WorkingMode <> Variables.WorkingModeType.DatabaseMode Then
+            If Variables.Config.WorkingMode <> Variables.WorkingModeType.LegalProfessionalMode Then
                 SpisColumn.Visible = False
             End If
 
@@ -507,7 +507,7 @@ Public Class MainForm
                     ReDim Preserve files(idx)
                     files(idx) = m.LocalDocument
                 Else
-                    If m.RowType = DocumentViewModel.RowTypeEnum.DatabaseQueue Then
+                    If m.RowType = DocumentViewModel.RowTypeEnum.SERVICE Then
                         m.LocalDocument = FileSystem.mdlFileSystem.DownloadFileLocal("", m.FileName, relativePath, "")
                         If m.LocalDocument = "" Then Continue For
                         fi = New FileInfo(m.LocalDocument)
@@ -534,7 +534,7 @@ Public Class MainForm
                     End If
 
                     idx += 1
-                    If m.RowType = DocumentViewModel.RowTypeEnum.DatabaseQueue Then
+                    If m.RowType = DocumentViewModel.RowTypeEnum.SERVICE Then
                         ReDim Preserve files(idx)
                         files(idx) = m.LocalDocument
                     Else
@@ -566,7 +566,7 @@ Public Class MainForm
                             System.IO.File.Delete(m.LocalSignedDocument)
                             System.IO.File.Delete(m.LocalDocument)
 
-                            If m.RowType = DocumentViewModel.RowTypeEnum.DatabaseQueue Then
+                            If m.RowType = DocumentViewModel.RowTypeEnum.SERVICE Then
                                 Dim sqlParams As DatabaseLayerParameter() = Nothing
                                 sql = "INSERT INTO PropertyList (property_name, parent_guid, value_type, value_char, property_type_guid) VALUES (@property_name, @parent_guid, @value_type, @value_char, @property_type_guid)"
                                 AddDabaseLayerParameter(sqlParams, "property_name", DatabaseLayerDBType.VARCHAR, "SIGNED_FILE")
@@ -581,7 +581,7 @@ Public Class MainForm
                                 AddDabaseLayerParameter(sqlParams, "property_name", DatabaseLayerDBType.VARCHAR, "SIGN")
                                 AddDabaseLayerParameter(sqlParams, "parent_guid", DatabaseLayerDBType.GUID, New Guid(m.ParentGuid))
                                 AddDabaseLayerParameter(sqlParams, "value_type", DatabaseLayerDBType.VARCHAR, "B")
-                                AddDabaseLayerParameter(sqlParams, "value_bit", DatabaseLayerDBType.BIT, True)
+                                AddDabaseLayerParameter(sqlParams, "value_bit", DatabaseLayerDBType.BOOLEAN, True)
                                 AddDabaseLayerParameter(sqlParams, "property_type_guid", DatabaseLayerDBType.GUID, New Guid(m.PropertyTypeGuid))
                                 Variables.Common.ExecuteSQL(sql, sqlParams)
                             Else

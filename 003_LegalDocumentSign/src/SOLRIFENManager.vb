@@ -286,7 +286,7 @@ Public Class SOLRIFENManager
 
    End Function
 
-   Private Sub api_OnUploadEnded(sender As Object, e As ApiWebRequestArgs) Handles DMSapi.OnUploadEnded
+   Private Sub api_OnUploadEnded(sender As Object, e As WebRequestArgs) Handles DMSapi.OnUploadEnded
        'just checks whether the upload/delete/rename/copy/move was sucessfull or not
        If e.Error Is Nothing Then
            If e.Response Is Nothing Then Return
@@ -296,10 +296,10 @@ Public Class SOLRIFENManager
                Dim id As Guid?
                Select Case CType([Enum].Parse(GetType(Methods), e.Method), Methods)
 
-                   Case Methods.Move, Methods.Copy
+                   Case Methods.MoveFile, Methods.CopyFile
                        result = JsonConvert.DeserializeObject(Of FileResult)(fileDetails)
-                   Case Methods.Upload
-                   Case Methods.Login
+                   Case Methods.UploadFile
+                   Case Methods.RequestToken
                        id = JsonConvert.DeserializeObject(Of Guid?)(fileDetails)
                        If id.HasValue Then
                            'get the client id and store it in our params

@@ -10,7 +10,7 @@ Public Class frmGroup
             If Trim(Naziv.Text) = "" OrElse Trim(Uvjet.Text) = "" Then
                 MsgBox("Odredite naziv i uvjet.", MsgBoxStyle.Information)
             Else
-                TM.Command(TransactionManager.CommandType.Save)
+                TM.Command(TransactionManager.CommandType.Command_Save)
                 ' Reached only when Save did not throw; when shown modally, this closes the dialog
                 ' with OK.
                 Me.DialogResult = DialogResult.OK

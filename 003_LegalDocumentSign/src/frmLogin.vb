@@ -49,8 +49,8 @@ Public Class frmLogin
             Dim LoginError As String = ""
             Dim DBServer As DatabaseServerViewModel = ServerList.GetSelectedDataRow
             Config.LastLoginServer = DBServer.Id
-            Common = New ObdaBex.Database.DatabaseLayer(ObdaBex.Database.DatabaseLayer.eDatabaseType._MSSQL)
-            Common.PrimaryKeyDBType = ObdaBex.Database.Types.DatabaseLayerDBType.UniqueIdentifier
+            Common = New ObdaBex.Database.DatabaseLayer(ObdaBex.Database.DatabaseLayer.eDatabaseType.SQLSERVER)
+            Common.PrimaryKeyDBType = ObdaBex.Database.Types.DatabaseLayerDBType.GUID
             Common.PrimaryKeyName = "guid"
             Common.Connect(DBServer.ConnectionString)
 

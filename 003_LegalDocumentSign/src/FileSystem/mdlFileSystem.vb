@@ -64,7 +64,7 @@ Namespace FileSystem
                 ' Only the Classic model is rooted under FilePath. SOLRIFEN paths go through unchanged
                 ' because the service resolves them.
                 Select Case Variables.Config.DatabaseServer.FileSystemModel
-                    Case Variables.Config.DatabaseServer.FileSystemModel.Classic
+                    Case Variables.Config.DatabaseServer.FileSystemModel.FILESYSTEM
                         Dim sDatabaseFilePath As String = FilePath
                         Dim sFinalFilePath As String = ""
 
@@ -90,7 +90,7 @@ Namespace FileSystem
         End Function
 
         Function DirectoryExists(path As String) As Boolean
-            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                 Return New DirectoryInfo(GeneratePath(path)).Exists
             Else
                 Return Variables.SOLRIFEN.DirectoryExists(path)
@@ -99,7 +99,7 @@ Namespace FileSystem
 
         Function FileExists(FolderPath As String, FileName As String) As Boolean
             Try
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     Return File.Exists(Path.Combine(GeneratePath(FolderPath), FileName))
                 Else
                     Return Variables.SOLRIFEN.FileExists(FolderPath, FileName)
@@ -146,7 +146,7 @@ Namespace FileSystem
 
         Public Function FileUpload(ByVal Path As String, ByVal FileName As String, ByVal Content() As Byte) As Boolean
 
-            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
 
                 Dim Fs As FileStream = Nothing
                 Try
@@ -185,7 +185,7 @@ Namespace FileSystem
                                    Optional ByVal DocumentPersonId As Long? = Nothing) As Boolean
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     Dim sSourceFile As String = ""
                     Dim sTargetFile As String = ""
 
@@ -237,7 +237,7 @@ Namespace FileSystem
 
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     Dim sSourceFile As String = ""
                     Dim sTargetFile As String = ""
 
@@ -279,7 +279,7 @@ Namespace FileSystem
 
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     Dim sSourceFile As String = ""
                     Dim sTargetFile As String = ""
 
@@ -324,7 +324,7 @@ Namespace FileSystem
         Function FileDelete(ByVal Path As String, ByVal FileName As String, ByVal DocumentPersonId As Long?) As Boolean
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     Dim sSourceFile As String = ""
 
                     If Path <> "" AndAlso FileName <> "" Then
@@ -351,7 +351,7 @@ Namespace FileSystem
         Function DeleteFiles(ByVal Files As String()) As Boolean
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     For Each File In Files
                         Dim sTargetPath As String = GeneratePath(File)
 
@@ -384,7 +384,7 @@ Namespace FileSystem
 
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     Dim sTargetPath As String = ""
 
                     If ParentDir <> "" AndAlso DirectoryName <> "" Then
@@ -417,7 +417,7 @@ Namespace FileSystem
         Function DeleteDirectory(ByVal Path As String, ByVal CaseId As Long?) As Boolean
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     ' A missing folder gives False in Classic mode. A folder that exists is
                     ' deleted together with everything in it.
                     If Not Directory.Exists(GeneratePath(Path)) Then
@@ -438,7 +438,7 @@ Namespace FileSystem
         Function BrowseDirectory(ByVal Path As String, ByVal IncludeFiles As Boolean, ByVal FileExtension As String) As FileInformation
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     Dim FolderContent As New FileInformation
 
                     Dim sTargetFolderPath = GeneratePath(Path)
@@ -524,7 +524,7 @@ Namespace FileSystem
         End Sub
 
         Function FileBrowse(ByVal Path As String, ByVal FileExtension As String, ByVal GetFileContent As Boolean) As FileInformation
-            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                 Dim sExtension = ""
 
                 If FileExtension = "" Then
@@ -560,7 +560,7 @@ Namespace FileSystem
             End If
         End Function
         Function FileContent(ByVal Path As String, ByVal FileName As String) As FileInformation
-            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                 Dim sTargetFile = ""
 
                 If Path <> "" And FileName <> "" Then
@@ -625,7 +625,7 @@ Namespace FileSystem
 
             ' In SOLRIFEN mode nothing is placed on the clipboard, because the entries are service
             ' paths that Explorer cannot resolve.
-            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+            If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                 Dim data As IDataObject = New DataObject(DataFormats.FileDrop, files)
 
                 ' prepare for move...
@@ -718,7 +718,7 @@ Namespace FileSystem
         Private Function SaveFileToDirectory(ByVal FI As FileInfo, ByVal Path As String, ByVal FileName As String) As Boolean
             Try
 
-                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.Classic) Then
+                If (Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.FILESYSTEM) Then
                     Dim sTargetPath As String = ""
 
                     sTargetPath = MakePathString(Path, FI.Name)
