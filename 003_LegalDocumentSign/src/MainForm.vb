@@ -127,7 +127,7 @@ Public Class MainForm
     Private Sub GroupNew()
         Try
             If Variables.Config.WorkingMode = Variables.WorkingModeType.FolderMode Then
-                Dim g As New GroupViewModel
+                Dim g As New GroupViewModel With {.Id = System.Guid.NewGuid.ToString}
                 Dim f As New frmFileGroup
                 f.Group = g
 
