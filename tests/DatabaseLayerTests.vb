@@ -1,0 +1,65 @@
+Imports ObdaBex.Database
+Imports ObdaBex.Database.Types
+
+Public Class DatabaseLayerTests
+
+    Private ReadOnly Db As DatabaseLayer = DatabaseFixture.LoadSchema()
+
+    <Fact>
+    Public Sub Connect_RefusesAWrongPassword()
+        Dim other As New DatabaseLayer(DatabaseLayer.eDatabaseType.SQLSERVER)
+        Assert.ThrowsAny(Of SqlClient.SqlException)(Function() other.Connect(DatabaseFixture.ConnectionString.Replace("Password=lds", "Password=kriva")))
+        Assert.Equal(ConnectionState.Open, Db.State)
+    End Sub
+
+    <Fact>
+    Public Sub Queries_WithAndWithoutParameters()
+        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES ('P-1/24')")
+        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES ('P-2/24')")
+        Dim guid = Db.GetSingleValue("SELECT guid FROM karton WHERE spis = 'P-1/24'")
+        Assert.IsType(Of Guid)(guid)
+
+        Dim p() As DatabaseLayerParameter = {New DatabaseLayerParameter("@guid", DatabaseLayerDBType.VARCHAR) With {.Value = guid.ToString()}}
+        Assert.Equal("P-1/24", Db.GetDataRow("SELECT spis FROM karton WHERE guid = @guid", p)("spis"))
+        Assert.Equal("P-1/24", Db.GetDataRow("karton", guid.ToString(), "guid")("spis"))
+        Assert.Equal(2, Db.GetDataTable("SELECT TOP 5 * FROM [karton]").Rows.Count)
+        Assert.Equal(1, Db.GetDataTable("SELECT * FROM karton WHERE spis = :spis", {New DatabaseLayerParameter(":spis", DatabaseLayerDBType.VARCHAR) With {.Value = "P-2/24"}}).Rows.Count)
+        Assert.Equal(2, Db.GetRowCount("karton"))
+        Dim spis() As DatabaseLayerParameter = {New DatabaseLayerParameter("@spis", DatabaseLayerDBType.VARCHAR) With {.Value = "P-2/24"}}
+        Assert.Equal(1, Db.GetRowCount("karton", "spis = @spis", spis))
+        Assert.Equal("P-2/24x", Db.GetSingleValue("SELECT ISNULL(spis, '') + 'x' FROM karton WHERE spis = @spis", spis))
+
+        Assert.Equal(1, Db.DeleteDataRow("karton", guid.ToString(), "guid"))
+        Assert.Equal(1, Db.GetRowCount("karton"))
+        Assert.ThrowsAny(Of SqlClient.SqlException)(Function() Db.ExecuteSQL("SELECT * FROM nema_tablice"))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateDataTable_InsertsARowAndReturnsItsKey()
+        Dim tb = Db.GetDataTableDefinition("signer_group")
+        Dim row = tb.NewRow()
+        row("naziv") = "Ugovori"
+        row("uvjet") = "spis LIKE 'P-%'"
+        tb.Rows.Add(row)
+        Assert.True(Db.UpdateDataTable("signer_group", tb, "guid", PrimaryKeyDBType:=DatabaseLayerDBType.GUID))
+        Assert.IsType(Of Guid)(row("guid"))
+        Assert.Equal("Ugovori", Db.GetSingleValue("signer_group", "naziv", row("guid").ToString(), "", "guid"))
+    End Sub
+
+    <Fact>
+    Public Sub Transaction_RolledBackLeavesNothing()
+        Db.BeginTransaction()
+        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES ('P-9/24')")
+        Assert.Equal(1, Db.GetRowCount("karton"))
+        Db.RollbackTransaction()
+        Assert.Equal(0, Db.GetRowCount("karton"))
+    End Sub
+
+    <Fact>
+    Public Sub GetTableList_ListsTheSchema()
+        Dim names = Db.GetTableList().Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)).ToLower()).ToList()
+        Assert.Contains("signer_group", names)
+        Assert.Contains("propertylist", names)
+    End Sub
+
+End Class
