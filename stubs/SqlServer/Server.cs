@@ -48,7 +48,9 @@ namespace SqlServerStandIn
         private const byte Batch = 1, Rpc = 3, Attention = 6, TransactionManager = 14, Login7 = 16, PreLogin = 18;
         private const byte GuidN = 0x24, IntN = 0x26, BitN = 0x68, FltN = 0x6D, DateTimeN = 0x6F, NVarChar = 0xE7, VarChar = 0xA7,
             VarBinary = 0xA5, Binary = 0xAD, NChar = 0xEF, Char = 0xAF, Text = 0x23, NText = 0x63, Image = 0x22, DecimalN = 0x6A, NumericN = 0x6C;
-        private static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
+        // Croatian_CI_AS: LCID 0x041A, code page 1250, in which the client sends varchar text.
+        private static readonly byte[] Collation = { 0x1A, 0x04, 0xD0, 0x00, 0x00 };
+        private static readonly Encoding CodePage = CodePagesEncodingProvider.Instance.GetEncoding(1250);
 
         private readonly TcpClient client;
         private readonly NetworkStream stream;
@@ -331,7 +333,7 @@ namespace SqlServerStandIn
         {
             if (bytes == null) return DBNull.Value;
             if (type == NVarChar || type == NChar || type == NText) return Encoding.Unicode.GetString(bytes);
-            if (type == VarChar || type == Char || type == Text) return Encoding.Latin1.GetString(bytes);
+            if (type == VarChar || type == Char || type == Text) return CodePage.GetString(bytes);
             return bytes;
         }
 
@@ -475,7 +477,7 @@ namespace SqlServerStandIn
                 {
                     case NVarChar: case NChar: case VarChar: case Char: case VarBinary: case Binary:
                         var bytes = value == null ? null : value is byte[] b ? b
-                            : type == NVarChar || type == NChar ? Encoding.Unicode.GetBytes(Text(value)) : Encoding.Latin1.GetBytes(Text(value));
+                            : type == NVarChar || type == NChar ? Encoding.Unicode.GetBytes(Text(value)) : CodePage.GetBytes(Text(value));
                         if (maxLength == 0xFFFF)
                         {
                             if (bytes == null) { data.Write(BitConverter.GetBytes(ulong.MaxValue)); return; }
