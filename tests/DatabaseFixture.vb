@@ -26,4 +26,11 @@ Public Class DatabaseFixture
         Return db
     End Function
 
+    ''' <summary>The schema with stubs/SqlServer/sample.sql loaded through the stand-in.</summary>
+    Public Shared Function LoadSample() As DatabaseLayer
+        Dim db = LoadSchema()
+        db.ExecuteSQL(File.ReadAllText(Path.Combine(Root, "stubs", "SqlServer", "sample.sql")))
+        Return db
+    End Function
+
 End Class

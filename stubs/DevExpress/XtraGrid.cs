@@ -32,11 +32,20 @@ namespace DevExpress.XtraGrid
         private object dataSource;
         private BaseView mainView;
 
+        /// <summary>A DataTable's row changes show at once, as the source tells of them.</summary>
         public object DataSource
         {
             get => dataSource;
-            set { dataSource = value; mainView?.RefreshData(); }
+            set
+            {
+                if (dataSource is DataTable old) { old.RowChanged -= SourceChanged; old.RowDeleted -= SourceChanged; }
+                dataSource = value;
+                if (value is DataTable table) { table.RowChanged += SourceChanged; table.RowDeleted += SourceChanged; }
+                mainView?.RefreshData();
+            }
         }
+
+        private void SourceChanged(object sender, DataRowChangeEventArgs e) => mainView?.RefreshData();
 
         public BaseView MainView
         {

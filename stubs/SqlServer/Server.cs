@@ -25,12 +25,25 @@ namespace SqlServerStandIn
         public static void Main(string[] args)
         {
             int port = 14330;
-            string pgHost = "127.0.0.1", pgPort = "5432";
+            string pgHost = "127.0.0.1", pgPort = "5432", run = null, database = "odvjetnik", user = "lds", password = "lds";
             for (int i = 0; i + 1 < args.Length; i += 2)
             {
                 if (args[i] == "--port") port = int.Parse(args[i + 1]);
                 if (args[i] == "--pg-host") pgHost = args[i + 1];
                 if (args[i] == "--pg-port") pgPort = args[i + 1];
+                if (args[i] == "--run") run = args[i + 1];
+                if (args[i] == "--database") database = args[i + 1];
+                if (args[i] == "--user") user = args[i + 1];
+                if (args[i] == "--password") password = args[i + 1];
+            }
+            if (run != null)
+            {
+                // Runs a T-SQL file as one batch, as sqlcmd would on SQL Server.
+                using var db = new NpgsqlConnection($"Host={pgHost};Port={pgPort};Username={user};Password={password};Database={database};Pooling=false");
+                db.Open();
+                using var command = new NpgsqlCommand(TSql.Translate(File.ReadAllText(run), out _, out _), db);
+                command.ExecuteNonQuery();
+                return;
             }
             var listener = new TcpListener(IPAddress.Loopback, port);
             listener.Start();
