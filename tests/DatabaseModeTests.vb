@@ -158,4 +158,39 @@ Public Class DatabaseModeTests
         Assert.True(signed.Length > 6)
     End Sub
 
+    <Theory>
+    <InlineData(Variables.FileSystemModelType.FILESYSTEM)>
+    <InlineData(Variables.FileSystemModelType.SOLRIFEN)>
+    Public Sub FileStorage_FilesAndFoldersOnEitherStorage(model As Variables.FileSystemModelType)
+        LoggedIn(model)
+        Dim bytes = Text.Encoding.UTF8.GetBytes("punomoć")
+        Assert.True(FileSystem.mdlFileSystem.CreateDirectory(Nothing, "", "arhiva"))
+        Assert.True(FileSystem.mdlFileSystem.DirectoryExists("arhiva"))
+        Assert.True(FileSystem.mdlFileSystem.FileUpload("arhiva", "a.txt", bytes))
+        Assert.True(FileSystem.mdlFileSystem.FileExists("arhiva", "a.txt"))
+        Assert.False(FileSystem.mdlFileSystem.FileExists("arhiva", "nema.txt"))
+        Assert.Equal(bytes, FileSystem.mdlFileSystem.FileContent("arhiva", "a.txt").FileContent)
+
+        Assert.True(FileSystem.mdlFileSystem.FileCopy("arhiva", "a.txt", "arhiva", "b.txt"))
+        Assert.True(FileSystem.mdlFileSystem.FileRename("arhiva", "b.txt", "c.txt"))
+        Assert.True(FileSystem.mdlFileSystem.FileMove("arhiva", "c.txt", "spisi", "c.txt", Nothing))
+        Assert.Equal({"a.txt"}, FileSystem.mdlFileSystem.FileBrowse("arhiva", "txt", True).Select(Function(f) f.Name))
+        Assert.Equal(bytes, FileSystem.mdlFileSystem.FileBrowse("spisi", "txt", True).Single(Function(f) f.Name = "c.txt").FileContent)
+        Dim tree = FileSystem.mdlFileSystem.BrowseDirectory("", True, "")
+        Assert.Equal({"a.txt"}, tree.Single(Function(f) f.Name = "arhiva").Select(Function(f) f.Name))
+
+        ' Open and save documents: a local copy to open, and a save that does not overwrite.
+        Assert.Equal(bytes, File.ReadAllBytes(FileSystem.mdlFileSystem.Open_Document("arhiva", "a.txt", OpenProcess:=False)))
+        Assert.Equal(bytes, FileSystem.mdlFileSystem.GetFileStream("arhiva", "a.txt").ToArray())
+        Assert.Equal("True", FileSystem.mdlFileSystem.SaveFileToDirectory(bytes, "arhiva", "a.txt"))
+        Assert.True(FileSystem.mdlFileSystem.FileExists("arhiva", "a1.txt"))
+
+        Assert.True(FileSystem.mdlFileSystem.FileDelete("arhiva", "a.txt", Nothing))
+        Assert.False(FileSystem.mdlFileSystem.FileExists("arhiva", "a.txt"))
+        Assert.True(FileSystem.mdlFileSystem.DeleteFiles({"spisi\c.txt"}))
+        Assert.False(FileSystem.mdlFileSystem.FileExists("spisi", "c.txt"))
+        Assert.True(FileSystem.mdlFileSystem.DeleteDirectory("arhiva", Nothing))
+        Assert.False(FileSystem.mdlFileSystem.DirectoryExists("arhiva"))
+    End Sub
+
 End Class
