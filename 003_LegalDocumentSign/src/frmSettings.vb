@@ -1,4 +1,4 @@
-Imports ObdaBex.Private.Functions
+Imports ObdaBex.Functions
 Imports DevExpress.XtraEditors
 
 Public Class frmSettings

@@ -4,6 +4,7 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 port=${LDS_SQL_PORT:-14330}
+if [ -z "$(pg_lsclusters -h)" ]; then pg_createcluster "$(ls /usr/lib/postgresql | sort -n | tail -1)" main; fi
 read -r version cluster status < <(pg_lsclusters -h | awk '{print $1, $2, $4}' | head -1)
 [ "$status" = online ] || pg_ctlcluster "$version" "$cluster" start
 psql() { su postgres -c "psql -v ON_ERROR_STOP=1 -tAc \"$1\""; }
