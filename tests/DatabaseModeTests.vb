@@ -138,13 +138,13 @@ Public Class DatabaseModeTests
             Assert.Equal(storageName, main.Static_FileSystem.Caption)
             Assert.Equal({"P-1/24", "R-7/24"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("spis"))))
 
-            ' The group's condition narrows the service queue; the limit is kept.
-            main.ONav.SelectedItem = Nothing
-            Db.ExecuteSQL("UPDATE signer_group SET uvjet = 'spis LIKE ''X-%'''")
-            main.menu_group_refresh.PerformClick()
-            main.ONav.Items.Clear()
+            ' The current group's condition narrows the service queue, not the Files rows.
+            Dim group = CType(main.ONav.SelectedItem.Tag, GroupViewModel)
+            group.Uvjet = "spis LIKE 'X-%'"
             main.menu_list_refresh.PerformClick()
-            Assert.Equal(2, main.DocumentView.RowCount)
+            Assert.Equal({"R-7/24"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("spis"))))
+            group.Uvjet = "spis LIKE 'P-%'"
+            main.menu_list_refresh.PerformClick()
 
             main.menu_list_sign_all.PerformClick()
             Assert.Equal(0, main.DocumentView.RowCount)
