@@ -37,22 +37,11 @@ Public Class DatabaseLayerParameter
     End Sub
 
     ''' <summary>
-    ''' The type follows the value: Guid, Date, Boolean, number, bytes, else text.
+    ''' A text parameter holding the value, as TransactionManager gives the key of the row it updates.
     ''' </summary>
     Public Sub New(ParameterName As String, Value As Object)
         Me.ParameterName = ParameterName
         Me.Value = Value
-        If TypeOf Value Is Guid Then
-            LayerDBType = DatabaseLayerDBType.GUID
-        ElseIf TypeOf Value Is Date Then
-            LayerDBType = DatabaseLayerDBType.DATETIME
-        ElseIf TypeOf Value Is Boolean Then
-            LayerDBType = DatabaseLayerDBType.BOOLEAN
-        ElseIf TypeOf Value Is Byte() Then
-            LayerDBType = DatabaseLayerDBType.BINARY
-        ElseIf Value IsNot Nothing AndAlso IsNumeric(Value) AndAlso Not TypeOf Value Is String Then
-            LayerDBType = DatabaseLayerDBType.NUMBER
-        End If
     End Sub
 
 End Class
