@@ -35,7 +35,6 @@ namespace DevExpress.Utils
         public void Add(T item) { items.Add(item); Changed?.Invoke(); }
         public void AddRange(T[] range) { items.AddRange(range); Changed?.Invoke(); }
         public void Clear() { items.Clear(); Changed?.Invoke(); }
-        public bool Remove(T item) { var removed = items.Remove(item); Changed?.Invoke(); return removed; }
         public int IndexOf(T item) => items.IndexOf(item);
         public IEnumerator<T> GetEnumerator() => items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => items.GetEnumerator();

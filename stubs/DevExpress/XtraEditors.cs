@@ -114,8 +114,6 @@ namespace DevExpress.XtraEditors
         public TextEdit() { Properties = new RepositoryItemTextEdit(this); }
         public RepositoryItemTextEdit Properties { get; }
         public bool EnterMoveNextControl { get; set; }
-        public object MenuManager { get; set; }
-        public object EditValue { get => Text; set => Text = value?.ToString() ?? ""; }
 
         protected override void OnKeyDown(KeyEventArgs e)
         {
