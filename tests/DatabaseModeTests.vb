@@ -77,6 +77,8 @@ Public Class DatabaseModeTests
                                 End Sub))
         Assert.NotNull(Variables.SOLRIFEN)
         Assert.True(Variables.SOLRIFEN.CreateDirectory("", "prijava"))
+        Variables.Config.DatabaseServer.SOLRIFENPassword = "kriva"
+        Assert.StartsWith("Pogrešan korisnik/lozinka/applicija za SOLRIFEN", Assert.ThrowsAny(Of Exception)(AddressOf FileSystem.mdlFileSystem.InitializeSOLRIFEN).Message)
 
         ' The next start offers the last server and user.
         Drive(AddressOf LegalDocumentSign.Functions.Main,
