@@ -20,7 +20,7 @@ for root in "$data/storage" "$data/solrifen"; do
     [ -f "$root/predmeti/tuzba.txt" ] || echo "Tužba" > "$root/predmeti/tuzba.txt"
 done
 if ! (exec 3<>/dev/tcp/127.0.0.1/8085) 2>/dev/null; then
-    nohup mono stubs/SOLRIFEN/bin/Debug/net48/SOLRIFENServer.exe --port 8085 --root "$data/solrifen" --app ldsign --user signer:tajna >"$data/solrifen.log" 2>&1 &
+    nohup mono stubs/SOLRIFEN/bin/Debug/net48/SOLRIFENServer.exe --port 8085 --root "$data/solrifen" --app ldsign --user signer:tajna </dev/null >"$data/solrifen.log" 2>&1 &
 fi
 # server.dat is the file format's DES encryption, with the key and IV the program holds.
 hex() { sed -n "s/.*$1 As String = \"\(.*\)\"/\1/p" 003_LegalDocumentSign/src/Functions.2.vb | base64 -d | od -An -tx1 | tr -d ' \n'; }

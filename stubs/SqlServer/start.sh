@@ -12,7 +12,7 @@ psql() { su postgres -c "psql -v ON_ERROR_STOP=1 -tAc \"$1\""; }
 [ "$(psql "SELECT 1 FROM pg_database WHERE datname='odvjetnik'")" = 1 ] || psql "CREATE DATABASE odvjetnik OWNER lds"
 if ! (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null; then
     dotnet build -nologo -v q SqlServerStandIn.csproj >/dev/null
-    nohup dotnet bin/Debug/net10.0/SqlServerStandIn.dll --port "$port" >/tmp/sqlserver-standin.log 2>&1 &
+    nohup dotnet bin/Debug/net10.0/SqlServerStandIn.dll --port "$port" </dev/null >/tmp/sqlserver-standin.log 2>&1 &
     for _ in $(seq 50); do (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null && break; sleep 0.2; done
 fi
 echo "SQL Server stand-in: Data Source=127.0.0.1,$port;User ID=lds;Password=lds;Initial Catalog=odvjetnik"
