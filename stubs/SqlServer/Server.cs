@@ -409,10 +409,10 @@ namespace SqlServerStandIn
 
             public byte[] BVarChar(string s) => new[] { (byte)s.Length }.Concat(Encoding.Unicode.GetBytes(s)).ToArray();
 
-            public void Token(byte token, byte[] body, bool withLength = true)
+            public void Token(byte token, byte[] body)
             {
                 data.WriteByte(token);
-                if (withLength && token != 0x79) data.Write(BitConverter.GetBytes((ushort)body.Length));
+                if (token != 0x79) data.Write(BitConverter.GetBytes((ushort)body.Length));
                 data.Write(body);
             }
 
