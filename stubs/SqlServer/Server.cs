@@ -41,7 +41,7 @@ namespace SqlServerStandIn
                 // Runs a T-SQL file as one batch, as sqlcmd would on SQL Server.
                 using var db = new NpgsqlConnection($"Host={pgHost};Port={pgPort};Username={user};Password={password};Database={database};Pooling=false");
                 db.Open();
-                using var command = new NpgsqlCommand(TSql.Translate(File.ReadAllText(run), out _, out _), db);
+                using var command = new NpgsqlCommand(TSql.Translate(File.ReadAllText(run), out _), db);
                 command.ExecuteNonQuery();
                 return;
             }
@@ -95,7 +95,7 @@ namespace SqlServerStandIn
                     {
                         case PreLogin: SendPreLogin(); continue;
                         case Login7: Login(message, reply); break;
-                        case Batch: Run(Encoding.Unicode.GetString(message, Headers(message), message.Length - Headers(message)), null, reply, false); break;
+                        case Batch: Run(Encoding.Unicode.GetString(message).Substring(Headers(message) / 2), null, reply, false); break;
                         case Rpc: RunRpc(message, reply); break;
                         case TransactionManager: Transact(message, reply); break;
                         case Attention: reply.Done(0xFD, 0x20, 0, 0); break;
@@ -357,7 +357,7 @@ namespace SqlServerStandIn
             string output = null;
             try
             {
-                var pgSql = TSql.Translate(sql, out output, out _);
+                var pgSql = TSql.Translate(sql, out output);
                 using var command = new NpgsqlCommand(pgSql, db, transaction);
                 foreach (var p in ps ?? new List<Param>())
                 {

@@ -34,7 +34,7 @@ namespace SqlServerStandIn
         private static readonly Regex SetEnd = new Regex(@"\G\s*(UNION|EXCEPT|INTERSECT)\b", I);
 
         /// <summary>The PostgreSQL form of a T-SQL batch; output names the variable its insert sets, if any.</summary>
-        public static string Translate(string sql, out string output, out string outputColumn)
+        public static string Translate(string sql, out string output)
         {
             var literals = new List<string>();
             // String literals stand aside while the text around them is rewritten.
@@ -44,14 +44,13 @@ namespace SqlServerStandIn
                 return "\u0001" + (literals.Count - 1) + "\u0001";
             });
 
-            output = outputColumn = null;
+            output = null;
             var insert = InsertOutput.Match(text);
             if (insert.Success)
             {
                 output = insert.Groups[6].Value;
-                outputColumn = insert.Groups[4].Value;
                 text = text.Substring(0, insert.Index) + "INSERT INTO " + insert.Groups[3].Value + " " + insert.Groups[5].Value
-                       + " RETURNING " + outputColumn + text.Substring(insert.Index + insert.Length);
+                       + " RETURNING " + insert.Groups[4].Value + text.Substring(insert.Index + insert.Length);
             }
             foreach (var (pattern, replacement) in Rewrites) text = pattern.Replace(text, replacement);
             text = LimitTops(text);
