@@ -14,17 +14,14 @@ Friend Module Ui
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
-                If index > steps.Length Then Return
-                If Failure Is Nothing AndAlso index < steps.Length Then
-                    If steps(index)() Then
-                        index += 1
-                    ElseIf OpenMessageBox() IsNot Nothing AndAlso Not Answers.Contains(steps(index)) Then
-                        Failure = New Exception("unexpected message: " & MessageText(OpenMessageBox()))
-                    End If
-                    If (DateTime.Now - started).TotalSeconds > 60 Then Failure = New TimeoutException("step " & index & " never found its form")
+                If Failure Is Nothing AndAlso index < steps.Length AndAlso steps(index)() Then
+                    index += 1
+                ElseIf Failure Is Nothing AndAlso OpenMessageBox() IsNot Nothing AndAlso (index = steps.Length OrElse Not Answers.Contains(steps(index))) Then
+                    Failure = New Exception("unexpected message: " & MessageText(OpenMessageBox()))
+                ElseIf Failure Is Nothing AndAlso index < steps.Length AndAlso (DateTime.Now - started).TotalSeconds > 60 Then
+                    Failure = New TimeoutException("step " & index & " never found its form")
                 End If
                 If Failure IsNot Nothing Then
-                    index = steps.Length + 1
                     For Each f In Application.OpenForms.Cast(Of Form)().ToList()
                         f.Close()
                     Next

@@ -127,7 +127,7 @@ Partial Class frmGroup
         Me.TM.DefaultValues = Nothing
         Me.TM.PrimaryKey = "guid"
         Me.TM.PrimaryKeyFunction = Nothing
-        Me.TM.PrimaryKeyType = ObdaBex.Database.Types.DatabaseLayerDBType.varchar
+        Me.TM.PrimaryKeyType = ObdaBex.Database.Types.DatabaseLayerDBType.GUID
         Me.TM.PrimaryKeyValue = Nothing
         Me.TM.Query = Nothing
         Me.TM.TableViewName = "signer_group"

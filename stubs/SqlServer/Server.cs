@@ -41,7 +41,7 @@ namespace SqlServerStandIn
                 // Runs a T-SQL file as one batch, as sqlcmd would on SQL Server.
                 using var db = new NpgsqlConnection($"Host={pgHost};Port={pgPort};Username={user};Password={password};Database={database};Pooling=false");
                 db.Open();
-                using var command = new NpgsqlCommand(TSql.Translate(File.ReadAllText(run), out _), db);
+                using var command = new NpgsqlCommand(TSql.Translate(File.ReadAllText(run), out _, out _), db);
                 command.ExecuteNonQuery();
                 return;
             }
@@ -355,10 +355,13 @@ namespace SqlServerStandIn
         {
             byte done = inProc ? (byte)0xFF : (byte)0xFD;
             string output = null;
+            NpgsqlTransaction own = null;
             try
             {
-                var pgSql = TSql.Translate(sql, out output);
-                using var command = new NpgsqlCommand(pgSql, db, transaction);
+                var pgSql = TSql.Translate(sql, out output, out var keyType);
+                // The insert of an OUTPUT ... INTO batch is undone when its key doesn't fit the table variable.
+                if (output != null && transaction == null) own = db.BeginTransaction();
+                using var command = new NpgsqlCommand(pgSql, db, transaction ?? own);
                 foreach (var p in ps ?? new List<Param>())
                 {
                     if ((p.Status & 1) != 0 && p.Name.TrimStart('@').Equals(output, StringComparison.OrdinalIgnoreCase)) continue;
@@ -374,7 +377,7 @@ namespace SqlServerStandIn
                         if (reader.FieldCount == 0) continue;
                         if (output != null)
                         {
-                            if (reader.Read()) outputValue = reader.GetValue(0);
+                            if (reader.Read()) outputValue = TSql.Declared(reader.GetValue(0), keyType);
                             while (reader.Read()) { }
                             continue;
                         }
@@ -383,6 +386,7 @@ namespace SqlServerStandIn
                     var affected = Math.Max(reader.RecordsAffected, 0);
                     reply.Done(done, 0x10, 0xC3, affected);
                 }
+                own?.Commit();
                 if (inProc)
                 {
                     reply.Token(0x79, BitConverter.GetBytes(0));
@@ -394,9 +398,10 @@ namespace SqlServerStandIn
                     reply.Done(0xFE, 0, 0xE0, 0);
                 }
             }
-            catch (Exception ex) when (ex is PostgresException || ex is NpgsqlException || ex is InvalidOperationException || ex is FormatException || ex is InvalidCastException)
+            catch (Exception ex) when (ex is PostgresException || ex is NpgsqlException || ex is InvalidOperationException || ex is FormatException || ex is InvalidCastException || ex is SqlServerError)
             {
-                reply.Error(50000, 16, ex.Message + " [" + sql + "]");
+                own?.Rollback();
+                reply.Error((ex as SqlServerError)?.Number ?? 50000, 16, ex.Message + " [" + sql + "]");
                 reply.Done(inProc ? (byte)0xFE : (byte)0xFD, 0x02, 0, 0);
             }
         }
