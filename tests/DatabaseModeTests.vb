@@ -131,29 +131,38 @@ Public Class DatabaseModeTests
     <InlineData(Variables.FileSystemModelType.SOLRIFEN, "SOLRIFEN")>
     Public Sub Documents_ListedSignedUploadedAndRecorded(model As Variables.FileSystemModelType, storageName As String)
         LoggedIn(model)
+        ' Two more Files rows to sign, the first one's file missing from storage.
+        File.WriteAllText(Path.Combine(Storage, "spisi", "novi.txt"), "novi")
+        For Each name In {"nema.txt", "novi.txt"}
+            Db.ExecuteSQL("INSERT INTO Files (parent_guid, folder, filename, for_sign) VALUES (@parent_guid, @folder, @filename, @for_sign)",
+                          New DatabaseLayerParameter() {New DatabaseLayerParameter("@parent_guid", "11111111-0000-0000-0000-000000000002"), New DatabaseLayerParameter("@folder", "spisi"),
+                           New DatabaseLayerParameter("@filename", name), New DatabaseLayerParameter("@for_sign", 1)})
+        Next
         If model = Variables.FileSystemModelType.SOLRIFEN Then
             Variables.SOLRIFEN.FileUpload("spisi", "ugovor.txt", File.ReadAllBytes(Path.Combine(Storage, "spisi", "ugovor.txt")))
+            Variables.SOLRIFEN.FileUpload("spisi", "novi.txt", File.ReadAllBytes(Path.Combine(Storage, "spisi", "novi.txt")))
             Variables.SOLRIFEN.FileUpload("predmeti", "tuzba.txt", File.ReadAllBytes(Path.Combine(Storage, "predmeti", "tuzba.txt")))
         End If
         Using main As New MainForm
             main.Show()
             Assert.Equal(storageName, main.Static_FileSystem.Caption)
-            Assert.Equal({"P-1/24", "R-7/24"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("spis"))))
+            Assert.Equal({"P-1/24", "R-7/24", "R-7/24", "R-7/24"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("spis"))))
 
             ' The current group's condition narrows the service queue, not the Files rows.
             Dim group = CType(main.ONav.SelectedItem.Tag, GroupViewModel)
             group.Uvjet = "spis LIKE 'X-%'"
             main.menu_list_refresh.PerformClick()
-            Assert.Equal({"R-7/24"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("spis"))))
+            Assert.Equal({"R-7/24", "R-7/24", "R-7/24"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("spis"))))
             group.Uvjet = "spis LIKE 'P-%'"
             main.menu_list_refresh.PerformClick()
 
-            main.menu_list_sign_all.PerformClick()
-            Assert.Equal(0, main.DocumentView.RowCount)
+            ' The missing document stays listed; the rest of the batch is uploaded and recorded.
+            Drive(AddressOf main.menu_list_sign_all.PerformClick)
+            Assert.Equal({"spisi\nema.txt"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("file_name"))))
         End Using
         Assert.Equal(1, Db.GetRowCount("PropertyList", "property_name = 'SIGN' AND value_bit = 1"))
         Assert.Equal(1, Db.GetRowCount("PropertyList", "property_name = 'SIGNED_FILE'"))
-        Assert.Equal(1, Db.GetRowCount("Files", "for_sign = 0 AND signed = 1 AND signed_date IS NOT NULL"))
+        Assert.Equal(2, Db.GetRowCount("Files", "for_sign = 0 AND signed = 1 AND signed_date IS NOT NULL"))
         Dim signedName = CStr(Db.GetSingleValue("SELECT value_char FROM PropertyList WHERE property_name = 'SIGNED_FILE'"))
         Dim signed = If(model = Variables.FileSystemModelType.SOLRIFEN, Variables.SOLRIFEN.ReadFile(signedName), File.ReadAllBytes(Path.Combine(Storage, signedName)))
         Assert.Equal("ugovor", Text.Encoding.UTF8.GetString(signed, 0, 6))

@@ -561,6 +561,7 @@ Public Class MainForm
                             System.IO.File.Delete(m.LocalDocument)
                         End If
                     Else
+                        If m.LocalDocument = "" Then Continue For
                         If FileSystem.mdlFileSystem.FileUpload(m.RelativePath, m.SignedDocumentName, FileSystem.mdlFileSystem.ReadFile(m.LocalSignedDocument)) Then
 
                             System.IO.File.Delete(m.LocalSignedDocument)
