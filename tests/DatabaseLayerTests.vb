@@ -22,7 +22,11 @@ Public Class DatabaseLayerTests
         Dim p() As DatabaseLayerParameter = {New DatabaseLayerParameter("@guid", DatabaseLayerDBType.VARCHAR) With {.Value = guid.ToString()}}
         Assert.Equal("P-1/24", Db.GetDataRow("SELECT spis FROM karton WHERE guid = @guid", p)("spis"))
         Assert.Equal("P-1/24", Db.GetDataRow("karton", guid.ToString(), "guid")("spis"))
+        Dim traced As String = Nothing
+        AddHandler Db.OnTrace, Sub(sender, e, sql) traced = sql
+        Db.TraceEnabled = True
         Assert.Equal(2, Db.GetDataTable("SELECT TOP 5 * FROM [karton]").Rows.Count)
+        Assert.Equal("SELECT TOP 5 * FROM [karton]", traced)
         Assert.Equal(1, Db.GetDataTable("SELECT * FROM karton WHERE spis = :spis", {New DatabaseLayerParameter(":spis", DatabaseLayerDBType.VARCHAR) With {.Value = "P-2/24"}}).Rows.Count)
         Assert.Equal(2, Db.GetRowCount("karton"))
         Dim spis() As DatabaseLayerParameter = {New DatabaseLayerParameter("@spis", DatabaseLayerDBType.VARCHAR) With {.Value = "P-2/24"}}

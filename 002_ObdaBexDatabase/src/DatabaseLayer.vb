@@ -321,10 +321,12 @@ Public Class DatabaseLayer
                 ' are not doubled on one instance.
                 AddHandler _SQLClient.OnDatabaseConnect, AddressOf DatabaseConnect
                 AddHandler _SQLClient.OnExecuteSQL, AddressOf ExecuteSQLFunction
+                AddHandler _SQLClient.OnTrace, AddressOf Trace
             Case eDatabaseType.ACCESS
                 _Access = New AccessLayer
                 AddHandler _Access.OnDatabaseConnect, AddressOf DatabaseConnect
                 AddHandler _Access.OnExecuteSQL, AddressOf ExecuteSQLFunction
+                AddHandler _Access.OnTrace, AddressOf Trace
         End Select
 
         'Set the layer with typical options
@@ -342,6 +344,13 @@ Public Class DatabaseLayer
         ' The sender is replaced with Me here too. The layer's own EventArgs are passed through
         ' unchanged.
         RaiseEvent OnDatabaseConnect(Me, e)
+    End Sub
+
+    ''' <summary>
+    ''' Re-Raise On trace, with this instance as sender
+    ''' </summary>
+    Private Sub Trace(sender As Object, e As EventArgs, sql As String)
+        RaiseEvent OnTrace(Me, e, sql)
     End Sub
 
     ''' <summary>
