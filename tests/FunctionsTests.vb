@@ -46,6 +46,13 @@ Public Class FunctionsTests
         Assert.Equal("1", DBFormatBool("true"))
         Assert.Equal("NULL", DBFormatDate(Nothing))
         Assert.Equal("05.03.2024", DBFormatDate(New DateTime(2024, 3, 5, 10, 0, 0), True))
+        Assert.Equal("TO_DATE('05.03.2024 13:04:05','dd.mm.yyyy hh24:mi:ss')", DBFormatDateOracle("2024-03-05 13:04:05"))
+    End Sub
+
+    <Fact>
+    Public Sub RGBColorAndTagContext_ReadTheirInput()
+        Assert.Equal(Drawing.Color.Red.ToArgb(), RGBColor(255).ToArgb())
+        Assert.Equal("<B>X</B>", GetFullTagContext("<a><b>x</b></a>", "b"))
     End Sub
 
     <Fact>

@@ -607,12 +607,12 @@ Public Module Functions
 		If tDate Is Nothing OrElse tDate.ToUpper = "NULL" Then
 			Return "NULL"
 		Else
-			' IsDate and DateValue read the text using the current culture's date order.
+			' IsDate, DateValue and CDate read the text using the current culture's date order.
 			If IsDate(tDate) Then
 				If Truncate = True Then
 					Return "TO_DATE('" & Format(DateValue(tDate), "dd.MM.yyyy") & "','dd.mm.yyyy')"
 				Else
-					Return "TO_DATE('" & Format(DateValue(tDate), "dd.MM.yyyy HH:mm:ss") & "','dd.mm.yyyy hh24:mi:ss')"
+					Return "TO_DATE('" & Format(CDate(tDate), "dd.MM.yyyy HH:mm:ss") & "','dd.mm.yyyy hh24:mi:ss')"
 				End If
 			Else
 				Return "NULL"
@@ -1135,7 +1135,7 @@ Public Module Functions
 		Dim B As Long
 
 		GetRBGFromCLRREF(tColor, R, G, B)
-		Return Color.FromArgb(RGB(R, G, B))
+		Return Color.FromArgb(R, G, B)
 
 	End Function
 

@@ -58,7 +58,7 @@ Public Module StringExtension
         End If
         If StartTagPos > 0 AndAlso EndTagPos > 0 Then
             If OuterContext = True Then
-                Ret = Mid(Source, StartTagPos, EndTagPos - StartTagPos + 1)
+                Ret = Mid(Source, StartTagPos, EndTagPos - StartTagPos)
             Else
                 Ret = Mid(Source, StartContext, EndContext - StartContext)
             End If
