@@ -16,10 +16,14 @@ namespace DevExpress.XtraGrid.Columns
 {
     public class GridColumn : Component
     {
+        private bool visible;
+        internal event Action VisibleChanged;
+
         public string Caption { get; set; }
         public string FieldName { get; set; }
         public string Name { get; set; }
-        public bool Visible { get; set; }
+        /// <summary>A column set not visible leaves its view at once.</summary>
+        public bool Visible { get => visible; set { visible = value; VisibleChanged?.Invoke(); } }
         public int VisibleIndex { get; set; } = -1;
         public int Width { get; set; } = 75;
     }
@@ -113,6 +117,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridView()
         {
             OptionsSelection.Changed += () => table.MultiSelect = OptionsSelection.MultiSelect;
+            Columns.Changed += () => { foreach (var column in Columns) { column.VisibleChanged -= RefreshData; column.VisibleChanged += RefreshData; } };
             table.SelectionChanged += (s, e) => { if (!filling) SelectionChanged?.Invoke(this, new Data.SelectionChangedEventArgs()); };
             table.KeyDown += (s, e) => KeyDown?.Invoke(this, e);
             table.MouseDown += (s, e) => MouseDown?.Invoke(this, e);
