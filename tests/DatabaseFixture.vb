@@ -26,6 +26,11 @@ Public Class DatabaseFixture
         Return db
     End Function
 
+    ''' <summary>Text parameters for the tests' own SQL, given as name and value in turn.</summary>
+    Public Shared Function Values(ParamArray nameAndValue() As Object) As DatabaseLayerParameter()
+        Return Enumerable.Range(0, nameAndValue.Length \ 2).Select(Function(i) New DatabaseLayerParameter(CStr(nameAndValue(2 * i)), nameAndValue(2 * i + 1))).ToArray()
+    End Function
+
     ''' <summary>The schema with stubs/SqlServer/sample.sql loaded through the stand-in.</summary>
     Public Shared Function LoadSample() As DatabaseLayer
         Dim db = LoadSchema()

@@ -14,9 +14,9 @@ Public Class DatabaseLayerTests
 
     <Fact>
     Public Sub Queries_WithAndWithoutParameters()
-        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES ('P-1/24')")
-        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES ('P-2/24')")
-        Dim guid = Db.GetSingleValue("SELECT guid FROM karton WHERE spis = 'P-1/24'")
+        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES (@spis)", DatabaseFixture.Values("@spis", "P-1/24"))
+        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES (@spis)", DatabaseFixture.Values("@spis", "P-2/24"))
+        Dim guid = Db.GetSingleValue("SELECT guid FROM karton WHERE spis = @spis", DatabaseFixture.Values("@spis", "P-1/24"))
         Assert.IsType(Of Guid)(guid)
 
         Dim p() As DatabaseLayerParameter = {New DatabaseLayerParameter("@guid", DatabaseLayerDBType.VARCHAR) With {.Value = guid.ToString()}}
@@ -53,7 +53,7 @@ Public Class DatabaseLayerTests
     <Fact>
     Public Sub Transaction_RolledBackLeavesNothing()
         Db.BeginTransaction()
-        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES ('P-9/24')")
+        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES (@spis)", DatabaseFixture.Values("@spis", "P-9/24"))
         Assert.Equal(1, Db.GetRowCount("karton"))
         Db.RollbackTransaction()
         Assert.Equal(0, Db.GetRowCount("karton"))

@@ -17,7 +17,7 @@ Public Class DatabaseModeTests
         Directory.CreateDirectory(Path.Combine(Storage, "predmeti"))
         File.WriteAllText(Path.Combine(Storage, "spisi", "ugovor.txt"), "ugovor")
         File.WriteAllText(Path.Combine(Storage, "predmeti", "tuzba.txt"), "tužba")
-        Db.ExecuteSQL("UPDATE config SET solrifen_url = '" & solrifen.Url & "', solrifen_app_id = '" & SolrifenServerFixture.AppId & "'")
+        Db.ExecuteSQL("UPDATE config SET solrifen_url = @url, solrifen_app_id = @app", DatabaseFixture.Values("@url", solrifen.Url, "@app", SolrifenServerFixture.AppId))
     End Sub
 
     ''' <summary>server.dat in the shared data folder, encrypted as the program reads it.</summary>
@@ -51,7 +51,7 @@ Public Class DatabaseModeTests
     Public Sub Login_RefusesBadUsersThenOpensTheMainWindowOnSolrifen()
         NewHome()
         WriteServerDat()
-        Db.ExecuteSQL("UPDATE config SET solrifen_type = 'SOLRIFEN'")
+        Db.ExecuteSQL("UPDATE config SET solrifen_type = @type", DatabaseFixture.Values("@type", "SOLRIFEN"))
         Drive(AddressOf LegalDocumentSign.Functions.Main,
               Form(Of frmSettings)(Sub(f)
                                        f.WorkingMode.EditValue = "L"
@@ -114,13 +114,13 @@ Public Class DatabaseModeTests
                                         f.Naziv.Text = "Radni sporovi"
                                         f.pb_spremi.PerformClick()
                                     End Sub))
-            Assert.Equal("Radni sporovi", Db.GetSingleValue("SELECT naziv FROM signer_group WHERE uvjet = 'spis LIKE ''R-%'''"))
+            Assert.Equal("Radni sporovi", Db.GetSingleValue("SELECT naziv FROM signer_group WHERE uvjet = @uvjet", DatabaseFixture.Values("@uvjet", "spis LIKE 'R-%'")))
             Assert.Equal("Radni sporovi", row("naziv"))
 
             Drive(AddressOf main.menu_group_delete.PerformClick, Answer(DialogResult.Yes))
             Assert.Equal(1, Db.GetRowCount("signer_group"))
             Assert.Equal(1, main.ONav.Items.Count)
-            Db.ExecuteSQL("INSERT INTO signer_group (naziv, uvjet) VALUES ('Svi', '1=1')")
+            Db.ExecuteSQL("INSERT INTO signer_group (naziv, uvjet) VALUES (@naziv, @uvjet)", DatabaseFixture.Values("@naziv", "Svi", "@uvjet", "1=1"))
             main.menu_group_refresh.PerformClick()
             Assert.Equal(2, main.GroupView.RowCount)
         End Using
@@ -135,8 +135,7 @@ Public Class DatabaseModeTests
         File.WriteAllText(Path.Combine(Storage, "spisi", "novi.txt"), "novi")
         For Each name In {"nema.txt", "novi.txt"}
             Db.ExecuteSQL("INSERT INTO Files (parent_guid, folder, filename, for_sign) VALUES (@parent_guid, @folder, @filename, @for_sign)",
-                          New DatabaseLayerParameter() {New DatabaseLayerParameter("@parent_guid", "11111111-0000-0000-0000-000000000002"), New DatabaseLayerParameter("@folder", "spisi"),
-                           New DatabaseLayerParameter("@filename", name), New DatabaseLayerParameter("@for_sign", 1)})
+                          DatabaseFixture.Values("@parent_guid", "11111111-0000-0000-0000-000000000002", "@folder", "spisi", "@filename", name, "@for_sign", 1))
         Next
         If model = Variables.FileSystemModelType.SOLRIFEN Then
             Variables.SOLRIFEN.FileUpload("spisi", "ugovor.txt", File.ReadAllBytes(Path.Combine(Storage, "spisi", "ugovor.txt")))
@@ -160,10 +159,10 @@ Public Class DatabaseModeTests
             Drive(AddressOf main.menu_list_sign_all.PerformClick)
             Assert.Equal({"spisi\nema.txt"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("file_name"))))
         End Using
-        Assert.Equal(1, Db.GetRowCount("PropertyList", "property_name = 'SIGN' AND value_bit = 1"))
-        Assert.Equal(1, Db.GetRowCount("PropertyList", "property_name = 'SIGNED_FILE'"))
-        Assert.Equal(2, Db.GetRowCount("Files", "for_sign = 0 AND signed = 1 AND signed_date IS NOT NULL"))
-        Dim signedName = CStr(Db.GetSingleValue("SELECT value_char FROM PropertyList WHERE property_name = 'SIGNED_FILE'"))
+        Assert.Equal(1, Db.GetRowCount("PropertyList", "property_name = @name AND value_bit = @value_bit", DatabaseFixture.Values("@name", "SIGN", "@value_bit", 1)))
+        Assert.Equal(1, Db.GetRowCount("PropertyList", "property_name = @name", DatabaseFixture.Values("@name", "SIGNED_FILE")))
+        Assert.Equal(2, Db.GetRowCount("Files", "for_sign = @no AND signed = @yes AND signed_date IS NOT NULL", DatabaseFixture.Values("@no", 0, "@yes", 1)))
+        Dim signedName = CStr(Db.GetSingleValue("SELECT value_char FROM PropertyList WHERE property_name = @name", DatabaseFixture.Values("@name", "SIGNED_FILE")))
         Dim signed = If(model = Variables.FileSystemModelType.SOLRIFEN, Variables.SOLRIFEN.ReadFile(signedName), File.ReadAllBytes(Path.Combine(Storage, signedName)))
         Assert.Equal("ugovor", Text.Encoding.UTF8.GetString(signed, 0, 6))
         Assert.True(signed.Length > 6)

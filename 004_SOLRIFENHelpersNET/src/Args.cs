@@ -32,7 +32,8 @@ namespace SOLRIFEN.Helpers.NET
         public DateTime LastWriteTime { get; set; }
     }
 
-    /// <summary>A finished request: its Methods name, the response and its body, or the error.</summary>
+    /// <summary>A finished request: its Methods name, the response and its body. ApiHelper leaves Error
+    /// empty: a failed request throws an ApiException instead.</summary>
     public class WebRequestArgs : EventArgs
     {
         public string Method { get; set; }
@@ -43,12 +44,9 @@ namespace SOLRIFEN.Helpers.NET
 
     public class ResponseErrorArgs : EventArgs
     {
-        public Exception Error { get; set; }
     }
 
     public class ProgressStatusArgs : EventArgs
     {
-        public long Done { get; set; }
-        public long Total { get; set; }
     }
 }

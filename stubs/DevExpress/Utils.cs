@@ -8,9 +8,9 @@ using System.Drawing;
 
 namespace DevExpress.Utils
 {
-    public enum HorzAlignment { Default, Near, Center, Far }
-    public enum FormatType { None, Numeric, DateTime, Custom }
-    public enum DefaultBoolean { True, False, Default }
+    public enum HorzAlignment { Default }
+    public enum FormatType { None }
+    public enum DefaultBoolean { Default }
 
     /// <summary>Styling only: kept and not drawn.</summary>
     public class AppearanceObject
@@ -35,7 +35,7 @@ namespace DevExpress.Utils
         public void Add(T item) { items.Add(item); Changed?.Invoke(); }
         public void AddRange(T[] range) { items.AddRange(range); Changed?.Invoke(); }
         public void Clear() { items.Clear(); Changed?.Invoke(); }
-        public int IndexOf(T item) => items.IndexOf(item);
+        internal int IndexOf(T item) => items.IndexOf(item);
         public IEnumerator<T> GetEnumerator() => items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => items.GetEnumerator();
     }
@@ -43,7 +43,7 @@ namespace DevExpress.Utils
 
 namespace DevExpress.Data
 {
-    public enum ColumnSortOrder { None, Ascending, Descending }
+    public enum ColumnSortOrder { None }
 
     public class SelectionChangedEventArgs : EventArgs
     {

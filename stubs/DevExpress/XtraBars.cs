@@ -10,15 +10,13 @@ using DevExpress.Utils;
 
 namespace DevExpress.XtraBars
 {
-    public enum BarItemPaintStyle { Standard, Caption, CaptionInMenu, CaptionGlyph }
-    public enum BarDockStyle { None, Left, Top, Right, Bottom, Standalone }
-    public enum BarCanDockStyle { None = 0, Floating = 1, Left = 2, Top = 4, Right = 8, Bottom = 16, Standalone = 32, All = 63 }
-    public enum BarItemLinkAlignment { Default, Left, Right }
+    public enum BarItemPaintStyle { CaptionGlyph }
+    public enum BarDockStyle { Bottom = 4, Standalone }
+    public enum BarCanDockStyle { Bottom }
+    public enum BarItemLinkAlignment { Right = 2 }
 
     public class ItemClickEventArgs : EventArgs
     {
-        public ItemClickEventArgs(BarItem item) { Item = item; }
-        public BarItem Item { get; }
     }
 
     public delegate void ItemClickEventHandler(object sender, ItemClickEventArgs e);
@@ -36,7 +34,7 @@ namespace DevExpress.XtraBars
         private string caption = "";
         internal readonly List<ToolStripItem> Shown = new List<ToolStripItem>();
 
-        public BarItem() { ImageOptions.Changed += Update; }
+        protected BarItem() { ImageOptions.Changed += Update; }
 
         public string Caption { get => caption; set { caption = value; Update(); } }
         public int Id { get; set; }
@@ -47,7 +45,7 @@ namespace DevExpress.XtraBars
 
         public event ItemClickEventHandler ItemClick;
 
-        public void PerformClick() => ItemClick?.Invoke(this, new ItemClickEventArgs(this));
+        public void PerformClick() => ItemClick?.Invoke(this, new ItemClickEventArgs());
 
         internal virtual ToolStripItem CreateShown() => new ToolStripStatusLabel();
 
@@ -84,8 +82,8 @@ namespace DevExpress.XtraBars
             BeginGroup = beginGroup;
         }
 
-        public BarItem Item { get; }
-        public bool BeginGroup { get; }
+        internal BarItem Item { get; }
+        internal bool BeginGroup { get; }
     }
 
     public class OptionsBar
@@ -128,7 +126,6 @@ namespace DevExpress.XtraBars
     /// </summary>
     public class BarManager : Component, ISupportInitialize
     {
-        public BarManager() { }
         public BarManager(IContainer container) { container?.Add(this); }
 
         public ItemCollection<Bar> Bars { get; } = new ItemCollection<Bar>();
@@ -168,8 +165,8 @@ namespace DevExpress.XtraBars
 
 namespace DevExpress.XtraBars.Navigation
 {
-    public enum CustomizationButtonVisibility { Default, Auto, Hidden, None }
-    public enum OfficeNavigationBarViewMode { Text, Compact, Popup }
+    public enum CustomizationButtonVisibility { None }
+    public enum OfficeNavigationBarViewMode { Popup }
 
     public class NavigationBarItem : Component
     {
@@ -181,8 +178,6 @@ namespace DevExpress.XtraBars.Navigation
 
     public class NavigationBarItemEventArgs : EventArgs
     {
-        public NavigationBarItemEventArgs(NavigationBarItem item) { Item = item; }
-        public NavigationBarItem Item { get; }
     }
 
     public delegate void NavigationBarItemEventHandler(object sender, NavigationBarItemEventArgs e);
@@ -210,7 +205,7 @@ namespace DevExpress.XtraBars.Navigation
                 if (value == selectedItem) return;
                 selectedItem = value;
                 foreach (LinkLabel label in Controls) label.LinkColor = label.Tag == value ? Color.Black : Color.Blue;
-                SelectedItemChanged?.Invoke(this, new NavigationBarItemEventArgs(value));
+                SelectedItemChanged?.Invoke(this, new NavigationBarItemEventArgs());
             }
         }
 

@@ -12,10 +12,10 @@ using DevExpress.XtraEditors.Controls;
 
 namespace DevExpress.XtraEditors.Controls
 {
-    public enum BorderStyles { Default, NoBorder, Simple, Flat, HotFlat, UltraFlat, Style3D, Office2003 }
-    public enum PictureSizeMode { Clip, Stretch, Zoom, Squeeze, StretchHorizontal, StretchVertical }
-    public enum PaintStyles { Default, Light }
-    public enum ButtonPredefines { Combo, Ellipsis, Glyph, Close }
+    public enum BorderStyles { NoBorder }
+    public enum PictureSizeMode { Zoom }
+    public enum PaintStyles { Light }
+    public enum ButtonPredefines { Combo }
 
     public class RadioGroupItem
     {
@@ -25,25 +25,16 @@ namespace DevExpress.XtraEditors.Controls
             Description = description;
         }
 
-        public object Value { get; set; }
-        public string Description { get; set; }
+        internal object Value { get; }
+        internal string Description { get; }
     }
 
     public class LookUpColumnInfo
     {
-        public LookUpColumnInfo(string fieldName, string caption)
-        {
-            FieldName = fieldName;
-            Caption = caption;
-        }
+        public LookUpColumnInfo(string fieldName, string caption) { }
 
         public LookUpColumnInfo(string fieldName, string caption, int width, FormatType formatType, string formatString, bool visible,
-            HorzAlignment alignment, Data.ColumnSortOrder sortOrder, DefaultBoolean allowSort) : this(fieldName, caption)
-        {
-        }
-
-        public string FieldName { get; set; }
-        public string Caption { get; set; }
+            HorzAlignment alignment, Data.ColumnSortOrder sortOrder, DefaultBoolean allowSort) { }
     }
 
     public class EditorButton
@@ -155,12 +146,8 @@ namespace DevExpress.XtraEditors
         internal RepositoryItemPictureEdit(PictureBox box) { this.box = box; }
         public bool AllowFocused { get; set; }
         public bool ShowMenu { get; set; }
-        public PictureSizeMode SizeMode
-        {
-            get => box.SizeMode == PictureBoxSizeMode.Zoom ? PictureSizeMode.Zoom : box.SizeMode == PictureBoxSizeMode.StretchImage ? PictureSizeMode.Stretch : PictureSizeMode.Clip;
-            set => box.SizeMode = value == PictureSizeMode.Zoom || value == PictureSizeMode.Squeeze ? PictureBoxSizeMode.Zoom
-                : value == PictureSizeMode.Clip ? PictureBoxSizeMode.Normal : PictureBoxSizeMode.StretchImage;
-        }
+        /// <summary>Zoom, the one mode the forms set, shows the whole picture.</summary>
+        public PictureSizeMode SizeMode { set => box.SizeMode = PictureBoxSizeMode.Zoom; }
     }
 
     public class PictureEdit : PictureBox
@@ -252,7 +239,7 @@ namespace DevExpress.XtraEditors
         public RepositoryItemRadioGroup Properties { get; } = new RepositoryItemRadioGroup();
         public event EventHandler SelectedIndexChanged;
 
-        public int SelectedIndex
+        private int SelectedIndex
         {
             get => selectedIndex;
             set

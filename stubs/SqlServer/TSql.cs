@@ -31,9 +31,6 @@ namespace SqlServerStandIn
             (new Regex(@"\buniqueidentifier\b", I), "uuid"),
             (new Regex(@"\bdatetime\b", I), "timestamp(3)"),
             (new Regex(@"\bbit\b", I), "smallint"),
-            (new Regex(@"\bn?varchar\s*\(\s*max\s*\)", I), "text"),
-            (new Regex(@"\bnvarchar\b", I), "varchar"),
-            (new Regex(@"\bimage\b|\bvarbinary\s*\(\s*max\s*\)", I), "bytea"),
             (new Regex(@"\bsysobjects\b", I), "(SELECT table_name::varchar AS name, 'U'::varchar AS xtype FROM information_schema.tables WHERE table_schema = current_schema() AND table_type = 'BASE TABLE') sysobjects"),
         };
 

@@ -12,7 +12,6 @@ namespace eOvrheSDK.eOvrheApiv2
     {
         /// <summary>True only when every file was signed.</summary>
         public bool success { get; set; }
-        public string message { get; set; }
     }
 
     public static class Client
@@ -29,16 +28,15 @@ namespace eOvrheSDK.eOvrheApiv2
                 case "SHA-1": digest = "SHA1"; break;
                 case "SHA-2":
                 case "SHA-256": digest = "SHA256"; break;
-                default: return new ResponseData { success = false, message = "unknown algorithm " + algorithm };
+                default: return new ResponseData { success = false };
             }
-            if (!Directory.Exists(outputFolder)) return new ResponseData { success = false, message = "no output folder " + outputFolder };
+            if (!Directory.Exists(outputFolder)) return new ResponseData { success = false };
             foreach (var file in files ?? new string[0])
             {
                 var target = Path.Combine(outputFolder, Path.GetFileNameWithoutExtension(file) + suffix + Path.GetExtension(file));
                 if (!File.Exists(file) || (File.Exists(target) && !overwrite))
                 {
                     response.success = false;
-                    response.message = "not signed: " + file;
                     continue;
                 }
                 var document = File.ReadAllBytes(file);
