@@ -14,12 +14,14 @@ Friend Module Ui
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
-                If Failure Is Nothing AndAlso index < steps.Length AndAlso steps(index)() Then
-                    index += 1
-                ElseIf Failure Is Nothing AndAlso OpenMessageBox() IsNot Nothing AndAlso (index = steps.Length OrElse Not Answers.Contains(steps(index))) Then
-                    Failure = New Exception("unexpected message: " & MessageText(OpenMessageBox()))
-                ElseIf Failure Is Nothing AndAlso index < steps.Length AndAlso (DateTime.Now - started).TotalSeconds > 60 Then
-                    Failure = New TimeoutException("step " & index & " never found its form")
+                If Failure Is Nothing Then
+                    If index < steps.Length AndAlso steps(index)() Then
+                        index += 1
+                    ElseIf OpenMessageBox() IsNot Nothing AndAlso (index = steps.Length OrElse Not Answers.Contains(steps(index))) Then
+                        Failure = New Exception("unexpected message: " & MessageText(OpenMessageBox()))
+                    ElseIf index < steps.Length AndAlso (DateTime.Now - started).TotalSeconds > 60 Then
+                        Failure = New TimeoutException("step " & index & " never found its form")
+                    End If
                 End If
                 If Failure IsNot Nothing Then
                     For Each f In Application.OpenForms.Cast(Of Form)().ToList()
