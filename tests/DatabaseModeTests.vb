@@ -41,6 +41,11 @@ Public Class DatabaseModeTests
         FileSystem.mdlFileSystem.InitializeSOLRIFEN()
     End Sub
 
+    ''' <summary>The column's values in the rows the document list shows.</summary>
+    Private Shared Function Listed(main As MainForm, column As String) As IEnumerable(Of String)
+        Return Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)(column)))
+    End Function
+
     Private Sub LoginAs(f As frmLogin, user As String, password As String)
         f.Username.Text = user
         f.Password.Text = password
@@ -145,19 +150,19 @@ Public Class DatabaseModeTests
         Using main As New MainForm
             main.Show()
             Assert.Equal(storageName, main.Static_FileSystem.Caption)
-            Assert.Equal({"P-1/24", "R-7/24", "R-7/24", "R-7/24"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("spis"))))
+            Assert.Equal({"P-1/24", "R-7/24", "R-7/24", "R-7/24"}, Listed(main, "spis"))
 
             ' The current group's condition narrows the service queue, not the Files rows.
             Dim group = CType(main.ONav.SelectedItem.Tag, GroupViewModel)
             group.Uvjet = "spis LIKE 'X-%'"
             main.menu_list_refresh.PerformClick()
-            Assert.Equal({"R-7/24", "R-7/24", "R-7/24"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("spis"))))
+            Assert.Equal({"R-7/24", "R-7/24", "R-7/24"}, Listed(main, "spis"))
             group.Uvjet = "spis LIKE 'P-%'"
             main.menu_list_refresh.PerformClick()
 
             ' The missing document stays listed; the rest of the batch is uploaded and recorded.
             Drive(AddressOf main.menu_list_sign_all.PerformClick)
-            Assert.Equal({"spisi\nema.txt"}, Enumerable.Range(0, main.DocumentView.RowCount).Select(Function(i) CStr(main.DocumentView.GetDataRow(i)("file_name"))))
+            Assert.Equal({"spisi\nema.txt"}, Listed(main, "file_name"))
         End Using
         Assert.Equal(1, Db.GetRowCount("PropertyList", "property_name = @name AND value_bit = @value_bit", DatabaseFixture.Values("@name", "SIGN", "@value_bit", 1)))
         Assert.Equal(1, Db.GetRowCount("PropertyList", "property_name = @name", DatabaseFixture.Values("@name", "SIGNED_FILE")))
