@@ -52,7 +52,7 @@ Public Class FunctionsTests
     <Fact>
     Public Sub RGBColorAndTagContext_ReadTheirInput()
         Assert.Equal(Drawing.Color.Red.ToArgb(), RGBColor(255).ToArgb())
-        Assert.Equal("<B>X</B>", GetFullTagContext("<a><b>x</b></a>", "b"))
+        Assert.Equal("<B>X</B>", GetFullTagContext("<a><br><b>x</b></a>", "b"))
     End Sub
 
     <Fact>

@@ -989,7 +989,7 @@ Public Module Functions
 												Reflection.BindingFlags.IgnoreCase, _
 										  Type.DefaultBinder, SQLServers, Nothing, _
 								System.Globalization.CultureInfo.CurrentCulture), _
-										  CultureInfo.CurrentCulture) - 1
+										  CultureInfo.CurrentCulture)
 
 				' The array grows by one element per server; ReDim Preserve copies it each
 				' time.
@@ -2491,7 +2491,11 @@ Public Module Functions
 		xs = New System.IO.Compression.GZipStream(ms, IO.Compression.CompressionMode.Decompress)
 
 		Dim toReturn(totalCount - 1) As Byte
-		xs.Read(toReturn, 0, totalCount)
+		' A single Read may return fewer bytes than asked for, so reading goes on until the array is full.
+		Dim read As Integer = 0
+		Do While read < totalCount
+			read += xs.Read(toReturn, read, totalCount - read)
+		Loop
 
 		Return toReturn
 	End Function
@@ -2543,24 +2547,27 @@ Public Module Functions
 	''' <param name="IsBodyHTML">Formatiranje body-ja kao HTML</param>
 	''' <returns>Vraća true ukoliko je mail poslan u suprotnom false</returns>
 	Public Function SendEmail(ByVal eMailFrom As String, ByVal eMailTo As String, ByVal eMailServer As String, ByVal Subject As String, ByVal Body As String, ByVal IsBodyHTML As Boolean, ByVal ParamArray Attachment As String()) As Boolean
-		Dim MyMailMessage As New System.Net.Mail.MailMessage(eMailFrom, eMailTo, Subject, Body)
-		MyMailMessage.IsBodyHtml = IsBodyHTML
+		' Disposing the message also disposes its attachments, which releases their files.
+		Using MyMailMessage As New System.Net.Mail.MailMessage(eMailFrom, eMailTo, Subject, Body)
+			MyMailMessage.IsBodyHtml = IsBodyHTML
 
-		Dim att As System.Net.Mail.Attachment = Nothing
-		If Attachment IsNot Nothing Then
-			For Each a_ As String In Attachment
-				att = New System.Net.Mail.Attachment(a_)
-				MyMailMessage.Attachments.Add(att)
-			Next
-		End If
+			Dim att As System.Net.Mail.Attachment = Nothing
+			If Attachment IsNot Nothing Then
+				For Each a_ As String In Attachment
+					att = New System.Net.Mail.Attachment(a_)
+					MyMailMessage.Attachments.Add(att)
+				Next
+			End If
 
-		' Signs in to the SMTP server as the Windows user running the application.
-		Dim smtp As New System.Net.Mail.SmtpClient(eMailServer) With {
-			.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
-		}
-		' A failed send throws, so the function only ever returns True. eMailTo may hold
-		' several addresses separated by commas.
-		smtp.Send(MyMailMessage)
+			' Signs in to the SMTP server as the Windows user running the application.
+			Using smtp As New System.Net.Mail.SmtpClient(eMailServer) With {
+				.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
+			}
+				' A failed send throws, so the function only ever returns True. eMailTo may hold
+				' several addresses separated by commas.
+				smtp.Send(MyMailMessage)
+			End Using
+		End Using
 
 		Return True
 	End Function

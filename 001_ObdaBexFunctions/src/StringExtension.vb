@@ -33,8 +33,9 @@ Public Module StringExtension
         ' Mid is 1-based, so StartPosition counts the characters to skip. The positions set below
         ' are 1-based.
         For i As Integer = StartPosition + 1 To Source.Length
-            ' The open tag has no closing bracket, so tags that carry attributes still match.
-            If Mid(Source, i, lOpenTag) = OpenTag Then
+            ' The open tag has no closing bracket, so tags that carry attributes still match; a tag
+            ' whose name only starts with Tag does not.
+            If Mid(Source, i, lOpenTag) = OpenTag AndAlso Not Mid(Source, i + lOpenTag, 1) Like "[A-Z0-9_:.-]" Then
                 If TagLevel = 0 Then StartTagPos = i
                 If TagLevel = 1 AndAlso StartContext <= 0 Then StartContext = i
                 TagLevel += 1
