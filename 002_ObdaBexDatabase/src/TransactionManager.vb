@@ -425,6 +425,7 @@ Public Class TransactionManager
         If (_tmPropertyForm.ShowDialog() = DialogResult.OK) Then
             ComponentChangeService.OnComponentChanged(SelComponent, Nothing, Nothing, Nothing)
         End If
+        _tmPropertyForm.Dispose()
     End Sub
 #End Region
 
@@ -451,7 +452,7 @@ Public Class TransactionManager
     End Property
     ''' <summary>
     ''' Built from the parts left by the last BuildSelectQuery and DataBind. _WherePart is set only
-    ''' by View and Select binds, and nothing clears it.
+    ''' by View and Select binds with a key, and every bind clears it first.
     ''' </summary>
     <System.ComponentModel.Browsable(False)> _
     Public ReadOnly Property DataQuery() As String
@@ -459,6 +460,7 @@ Public Class TransactionManager
             Dim str As New System.Text.StringBuilder
             str.Append(" SELECT ")
             str.Append(" " & _SelectPart & " ")
+            str.Append(" FROM " & TableViewName & " ")
             If Not _WherePart = "" Then
                 str.Append(" WHERE " & _WherePart & " ")
             End If
@@ -588,14 +590,18 @@ Public Class TransactionManager
                 End If
 
                 Dim bTrace As Boolean = Common.TraceEnabled
-                ' When a key value is present the save is an update. Without a WHERE clause the
-                ' UPDATE would change every row of the table, so the save is refused here.
-                If Not _PrimaryKeyValue = "" Then
+                ' When a key value is present, or the bind loaded rows, the save is an update.
+                ' Without a WHERE clause the UPDATE would change every row of the table, so the
+                ' save is refused here.
+                If Not _PrimaryKeyValue = "" OrElse FirstCommand = CommandType.Command_Select OrElse FirstCommand = CommandType.Command_View Then
                     'update
                     If Not bWhereExist Then
                         MsgBox("WHERE Expression does not exist in query. Update is not allowed.")
                         Return -1
                     End If
+                    ' The key is read now, so a row saved again after its insert is updated by the
+                    ' key the insert returned.
+                    _tmSQLAD.UpdateCommand.Parameters(Common.GetParameterPrefix & PrimaryKey).Value = _PrimaryKeyValue
                 End If
 
                 sqlRows = _tmSQLAD.Update(_tmDS)
@@ -614,7 +620,7 @@ Public Class TransactionManager
                     End If
                     Common.RaiseOnExecuteSQLEvent(TableViewName, oTmp, SQLExecutionReason.INSERT)
                 Else
-                    Common.RaiseOnExecuteSQLEvent(TableViewName, _tmSQLAD.UpdateCommand.Parameters(Common.GetParameterPrefix & Me.PrimaryKey).Value, SQLExecutionReason.UPDATE)
+                    Common.RaiseOnExecuteSQLEvent(TableViewName, _PrimaryKeyValue, SQLExecutionReason.UPDATE)
                 End If
                 Dim eventArgs As New DataSetEventArgs(_tmDS)
                 RaiseEvent TM_Post_Save(Me, eventArgs)
@@ -792,6 +798,7 @@ Public Class TransactionManager
             Dim aPrimaryKey() As DataColumn = Nothing, aParameters() As DatabaseLayerParameter = Nothing, iIndex As Integer = -1
 
             bWhereExist = False
+            _WherePart = ""
             _tmDS = New DataSet()
             _tmBS = New BindingSource()
             hColumns = New Hashtable
@@ -841,8 +848,10 @@ Public Class TransactionManager
                 Case CommandType.Command_New, CommandType.Command_Copy
                     ' WHERE 1=2 matches no row, so Fill returns only the schema and the table
                     ' starts empty. New then adds its single row with AddNew, while Copy leaves
-                    ' the table empty.
+                    ' the table empty. A missing key becomes empty, so the UPDATE gets its WHERE
+                    ' clause for the key the insert returns.
                     sSelect = " SELECT " & sSelect & " FROM " & TableViewName & " WHERE 1=2"
+                    _PrimaryKeyValue = If(_PrimaryKeyValue, "")
             End Select
 
             _tmSQLAD = New SqlClient.SqlDataAdapter(sSelect, CType(Common.GetConnection, SqlClient.SqlConnection))
@@ -980,8 +989,8 @@ Public Class TransactionManager
                 If Not _PrimaryKey = "" AndAlso Not _PrimaryKeyValue Is Nothing Then
                     iIndex += 1
                     ReDim Preserve aParameters(iIndex)
-                    ' The key parameter holds the value fixed at bind time and has no source
-                    ' column, so every updated row is matched on that one key.
+                    ' The key parameter has no source column: Save gives it the current key
+                    ' value, so every updated row is matched on that one key.
                     aParameters(iIndex) = New DatabaseLayerParameter(Common.GetParameterPrefix & _PrimaryKey, CObj(_PrimaryKeyValue))
                 End If
                 _tmSQLAD.UpdateCommand.Parameters.AddRange(Functions.ParametersToSQL(aParameters))
@@ -990,7 +999,7 @@ Public Class TransactionManager
             'create delete command
             sDelete = "DELETE FROM " & TableViewName
             If Not _PrimaryKey = "" AndAlso Not _PrimaryKeyValue Is Nothing Then
-                sWhereDelete &= " " & _PrimaryKey & " = ? AND"
+                sWhereDelete &= " " & _PrimaryKey & " = " & Common.GetParameterPrefix & _PrimaryKey & " AND"
             End If
             If Not sWhereDelete = "" Then
                 sWhereDelete = Mid(sWhereDelete, 1, Len(sWhereDelete) - 3)
@@ -998,9 +1007,9 @@ Public Class TransactionManager
             End If
             _tmSQLAD.DeleteCommand = New SqlClient.SqlCommand(sDelete)
             If Not _PrimaryKey = "" AndAlso Not _PrimaryKeyValue Is Nothing Then
-                ' SourceVersion Original makes the delete match the key the row had when it was
-                ' loaded, not an edited value.
-                _tmSQLAD.DeleteCommand.Parameters.Add(Common.GetParameterPrefix & _PrimaryKey, CType(PrimaryKeyType, SqlDbType), 32767, _PrimaryKey).SourceVersion = DataRowVersion.Original
+                ' The table's columns are the sn_expr aliases, so, as in the update, the key is
+                ' given by its value, not by a source column.
+                _tmSQLAD.DeleteCommand.Parameters.AddRange(Functions.ParametersToSQL({New DatabaseLayerParameter(Common.GetParameterPrefix & _PrimaryKey, CObj(_PrimaryKeyValue))}))
             End If
 
             ' The BindingSource points at the single filled table, so all controls share its
@@ -1050,7 +1059,7 @@ Public Class TransactionManager
                     Return DatabaseLayerDBType.DATETIME
                 Case "SYSTEM.STRING"
                     Return DatabaseLayerDBType.VARCHAR
-                Case "SYSTEM.ARRAY", "SYSTEM.BYTE"
+                Case "SYSTEM.ARRAY", "SYSTEM.BYTE", "SYSTEM.BYTE[]"
                     Return DatabaseLayerDBType.BINARY
                 Case "SYSTEM.BOOLEAN"
                     Return DatabaseLayerDBType.BOOLEAN
@@ -1129,6 +1138,10 @@ Public Class TransactionManager
 
         If _tmDS.Tables(0).Rows.Count <= 0 Then
             Return False
+        End If
+        ' An added row has no Original version to compare with.
+        If _tmDS.Tables(0).Rows(0).RowState = DataRowState.Added Then
+            Return True
         End If
         For i As Integer = 0 To _tmDS.Tables(0).Columns.Count - 1
             ' Equals compares the boxed values, so DBNull equals DBNull and an unchanged column
