@@ -45,9 +45,23 @@ Public Class DatabaseLayerTests
         row("naziv") = "Ugovori"
         row("uvjet") = "spis LIKE 'P-%'"
         tb.Rows.Add(row)
-        Assert.True(Db.UpdateDataTable("signer_group", tb, "guid", PrimaryKeyDBType:=DatabaseLayerDBType.GUID))
+        Assert.True(Db.UpdateDataTable("signer_group", tb, "guid", {"guid"}, PrimaryKeyDBType:=DatabaseLayerDBType.GUID))
         Assert.IsType(Of Guid)(row("guid"))
+        Assert.False(tb.Columns("guid").ReadOnly)
         Assert.Equal("Ugovori", Db.GetSingleValue("signer_group", "naziv", row("guid").ToString(), "", "guid"))
+
+        row("naziv") = "Punomoći"
+        Assert.True(Db.UpdateDataTable("signer_group", tb, "guid", IncludedFields:={"naziv"}, PrimaryKeyDBType:=DatabaseLayerDBType.GUID))
+        Assert.Equal("Punomoći", Db.GetSingleValue("signer_group", "naziv", row("guid").ToString(), "", "guid"))
+
+        Db.ExecuteSQL("DROP TABLE IF EXISTS mjere")
+        Db.ExecuteSQL("CREATE TABLE mjere (guid uniqueidentifier NOT NULL DEFAULT NEWID() PRIMARY KEY, tezina real)")
+        Dim mjere As New DataTable
+        mjere.Columns.Add("guid", GetType(Guid))
+        mjere.Columns.Add("tezina", GetType(Single))
+        mjere.Rows.Add(DBNull.Value, 2.5F)
+        Assert.True(Db.UpdateDataTable("mjere", mjere, "guid", PrimaryKeyDBType:=DatabaseLayerDBType.GUID))
+        Assert.Equal(2.5, CDbl(Db.GetSingleValue("SELECT tezina FROM mjere")))
     End Sub
 
     <Fact>
@@ -57,6 +71,34 @@ Public Class DatabaseLayerTests
         Assert.Equal(1, Db.GetRowCount("karton"))
         Db.RollbackTransaction()
         Assert.Equal(0, Db.GetRowCount("karton"))
+
+        Db.BeginTransaction()
+        Db.Connect(DatabaseFixture.ConnectionString)
+        Db.BeginTransaction()
+        Db.ExecuteSQL("INSERT INTO karton (spis) VALUES (@spis)", DatabaseFixture.Values("@spis", "P-10/24"))
+        Db.CommitTransaction()
+        Assert.Equal(1, Db.GetRowCount("karton"))
+    End Sub
+
+    <Fact>
+    Public Sub Facade_TracesAccessFormatsDatesInAnyCultureAndClosesOnDispose()
+        Dim access As New DatabaseLayer(DatabaseLayer.eDatabaseType.ACCESS)
+        access.TraceEnabled = True
+        Assert.True(access.TraceEnabled)
+
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Assert.Equal("CONVERT(datetime, '2024-03-05 13:04:05', 120)", Db.DBFormatDate(New DateTime(2024, 3, 5, 13, 4, 5)))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+
+        Dim connection As IDbConnection
+        Using other = DatabaseFixture.Connect()
+            connection = CType(other.GetConnection, IDbConnection)
+        End Using
+        Assert.Equal(ConnectionState.Closed, connection.State)
     End Sub
 
     <Fact>

@@ -204,6 +204,9 @@ Public Class AccessLayer
         If _Connection IsNot Nothing Then
             If _Connection.State = ConnectionState.Open Then
                 RaiseEvent OnDatabaseConnect(Me, New System.EventArgs)
+            Else
+                ' A closed connection has ended its transaction.
+                _Transaction = Nothing
             End If
         End If
     End Sub
@@ -862,9 +865,9 @@ Public Class AccessLayer
 
             If Not OnlyDeleted AndAlso drModified.RowState = DataRowState.Added Then
 
-                ' This array holds indexes 0 to 100: at most 100 included columns plus the output
-                ' key parameter. Unused slots stay Nothing and ExecuteSQL skips them.
-                Dim ap(100) As OleDbParameter
+                ' This array has a slot for each column plus the output key parameter. Unused slots
+                ' stay Nothing and ExecuteSQL skips them.
+                Dim ap(TB.Columns.Count) As OleDbParameter
                 Dim ParamCnt As Integer = -1
 
                 ' Build the parameter list
@@ -900,7 +903,8 @@ Public Class AccessLayer
                         ElseIf tbColumn.DataType.Equals(GetType(Boolean)) Then
                             ap(ParamCnt) = New OleDbParameter(ParamPrefix & tbColumn.ColumnName, SqlDbType.Bit)
                         Else
-                            ' Other types not handled (e.g. arrays)
+                            ' Other types (e.g. arrays) take their type from the value.
+                            ap(ParamCnt) = New OleDbParameter() With {.ParameterName = ParamPrefix & tbColumn.ColumnName}
                         End If
 
                         ' The value is taken from the row's current version.
@@ -927,11 +931,12 @@ Public Class AccessLayer
                 ExecuteSQL(sql, ap)
 
                 ' Get the value of an IDENTITY column
+                TB.Columns(PrimaryKeyName).ReadOnly = False
                 drModified(PrimaryKeyName) = ap(ParamCnt).Value
 
             ElseIf Not OnlyDeleted AndAlso drModified.RowState = DataRowState.Modified AndAlso PrimaryKeyName <> "" Then
 
-                Dim ap(100) As OleDbParameter
+                Dim ap(TB.Columns.Count) As OleDbParameter
                 Dim ParamCnt As Integer = -1
 
                 ' Build the parameter list
@@ -946,9 +951,8 @@ Public Class AccessLayer
                     ' Skip primary key field
                     If blnInclude AndAlso PrimaryKeyName <> "" AndAlso PrimaryKeyName.ToLower = tbColumn.ColumnName.ToLower AndAlso TypeOf drModified(tbColumn) Is DBNull Then blnInclude = False
 
-                    If Not tbColumn.ReadOnly Then
-                        ' The key column gets no SET entry but still receives a parameter, which
-                        ' supplies its current value to the WHERE clause.
+                    ' The key column gets no SET entry; its parameter is added after the loop.
+                    If Not tbColumn.ReadOnly AndAlso PrimaryKeyName.ToLower <> tbColumn.ColumnName.ToLower Then
                         If PrimaryKeyName.ToLower <> tbColumn.ColumnName.ToLower Then
                             sCols &= "," & tbColumn.ColumnName & "=" & ParamPrefix & tbColumn.ColumnName
                         End If
@@ -967,7 +971,8 @@ Public Class AccessLayer
                         ElseIf tbColumn.DataType.Equals(GetType(Boolean)) Then
                             ap(ParamCnt) = New OleDbParameter(ParamPrefix & tbColumn.ColumnName, SqlDbType.Bit)
                         Else
-                            ' Other types not handled (e.g. arrays)
+                            ' Other types (e.g. arrays) take their type from the value.
+                            ap(ParamCnt) = New OleDbParameter() With {.ParameterName = ParamPrefix & tbColumn.ColumnName}
                         End If
 
                         ' The value is taken from the row's current version.
@@ -976,6 +981,10 @@ Public Class AccessLayer
 
 
                 Next
+                ' OleDb binds parameters by position, so the key's parameter comes last, as its
+                ' placeholder in the WHERE clause does. It holds the key the row was read with.
+                ParamCnt += 1
+                ap(ParamCnt) = New OleDbParameter(ParamPrefix & PrimaryKeyName, drModified(PrimaryKeyName, DataRowVersion.Original))
 
                 ' Create the SQL for the update
                 sql = "UPDATE " & TableName & " SET " & Mid(sCols, 2) & " WHERE " & PrimaryKeyName & "=" & ParamPrefix & PrimaryKeyName

@@ -80,8 +80,13 @@ Public Class DatabaseLayer
         End Get
         Set(value As Boolean)
             _TraceEnabled = value
-            ' The trace flag is forwarded only to the SQL Server layer field.
-            _SQLClient.TraceEnabled = value
+            ' The trace flag is forwarded to the layer that exists.
+            Select Case DatabaseType
+                Case eDatabaseType.SQLSERVER
+                    _SQLClient.TraceEnabled = value
+                Case eDatabaseType.ACCESS
+                    _Access.TraceEnabled = value
+            End Select
         End Set
     End Property
 
@@ -544,8 +549,9 @@ Public Class DatabaseLayer
     ''' <returns></returns>
     Public Function DBFormatDate(Value As DateTime) As String
         ' This goes through the string overload, so both overloads emit the same CONVERT text. The
-        ' format has whole seconds only, so any fraction of a second is lost.
-        Return DBFormatDate(Format(Value, "dd.MM.yyyy HH:mm:ss"), False)
+        ' text is in the ISO order, which every culture reads back the same. The format has whole
+        ' seconds only, so any fraction of a second is lost.
+        Return DBFormatDate(Format(Value, "yyyy-MM-dd HH:mm:ss"), False)
     End Function
 
     ''' <summary>
@@ -1161,7 +1167,9 @@ Public Class DatabaseLayer
         If Not Me.disposedValue Then
 
             If disposing Then
-
+                ' The active layer's connection is closed and released with the facade.
+                Dim Connection As IDisposable = GetConnection
+                If Connection IsNot Nothing Then Connection.Dispose()
             End If
 
         End If

@@ -149,7 +149,7 @@ Module Functions
                 Case Types.DatabaseLayerDBType.GUID
                     _value.OleDbType = OleDb.OleDbType.Guid
                 Case Types.DatabaseLayerDBType.DATETIME
-                    _value.OleDbType = OleDb.OleDbType.DBDate
+                    _value.OleDbType = OleDb.OleDbType.Date
                 Case Types.DatabaseLayerDBType.BOOLEAN
                     _value.OleDbType = OleDb.OleDbType.Boolean
                 Case Types.DatabaseLayerDBType.BINARY

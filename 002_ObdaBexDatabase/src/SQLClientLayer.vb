@@ -122,6 +122,9 @@ Public Class SQLClientLayer
         If _Connection IsNot Nothing Then
             If _Connection.State = ConnectionState.Open Then
                 RaiseEvent OnDatabaseConnect(Me, New EventArgs)
+            Else
+                ' A closed connection has ended its transaction.
+                _Transaction = Nothing
             End If
         End If
 
@@ -335,13 +338,15 @@ Public Class SQLClientLayer
 
         Dim l_SQLCommand As New SqlClient.SqlCommand(SQL, _Connection, _Transaction)
 
-        For Each l_sqlP As SqlParameter In Parameters
+        If Parameters IsNot Nothing Then
+            For Each l_sqlP As SqlParameter In Parameters
 
-            If l_sqlP IsNot Nothing Then
-                l_SQLCommand.Parameters.Add(l_sqlP)
-            End If
+                If l_sqlP IsNot Nothing Then
+                    l_SQLCommand.Parameters.Add(l_sqlP)
+                End If
 
-        Next
+            Next
+        End If
 
         l_SQLCommand.CommandType = CommandType.Text
         l_SQLCommand.CommandTimeout = 0
@@ -351,6 +356,7 @@ Public Class SQLClientLayer
 
         Dim DTT As New DataTable
         DTT.Load(l_sqlDR)
+        l_SQLCommand.Parameters.Clear()
 
         Return DTT
 
@@ -634,6 +640,9 @@ Public Class SQLClientLayer
 
         Dim OldPrimaryKeyValue As Object = Nothing
 
+        ' The marks below steer this call only: the columns get their own ReadOnly flags back at the end.
+        Dim ReadOnlyColumns As List(Of DataColumn) = TB.Columns.Cast(Of DataColumn).Where(Function(DC) DC.ReadOnly).ToList()
+
         'Excluded Fields
         If ExcludedFields IsNot Nothing AndAlso ExcludedFields.Length > 0 Then
             For Each DC As DataColumn In TB.Columns
@@ -668,7 +677,7 @@ Public Class SQLClientLayer
             'INSERT
             If OnlyDeleted = False AndAlso DR.RowState = DataRowState.Added Then
 
-                Dim Params(100) As SqlClient.SqlParameter
+                Dim Params(TB.Columns.Count) As SqlClient.SqlParameter
                 Dim Index As Integer = -1
 
                 For Each l_DataColumn As DataColumn In TB.Columns
@@ -696,7 +705,9 @@ Public Class SQLClientLayer
                         OrElse l_DataColumn.DataType.Equals(GetType(Short)) _
                         OrElse l_DataColumn.DataType.Equals(GetType(Integer)) _
                         OrElse l_DataColumn.DataType.Equals(GetType(Long)) _
-                        OrElse l_DataColumn.DataType.Equals(GetType(Double)) Then
+                        OrElse l_DataColumn.DataType.Equals(GetType(Double)) _
+                        OrElse l_DataColumn.DataType.Equals(GetType(Single)) _
+                        OrElse l_DataColumn.DataType.Equals(GetType(Byte)) Then
 
                             Params(Index) = New SqlClient.SqlParameter(VarIndicator & l_DataColumn.ColumnName, SqlDbType.Float)
 
@@ -716,6 +727,14 @@ Public Class SQLClientLayer
 
                             Params(Index) = New SqlClient.SqlParameter(VarIndicator & l_DataColumn.ColumnName, SqlDbType.Bit)
 
+                        ElseIf l_DataColumn.DataType.Equals(GetType(Byte())) Then
+
+                            Params(Index) = New SqlClient.SqlParameter(VarIndicator & l_DataColumn.ColumnName, SqlDbType.Image)
+
+                        ElseIf l_DataColumn.DataType.Equals(GetType(TimeSpan)) Then
+
+                            Params(Index) = New SqlClient.SqlParameter(VarIndicator & l_DataColumn.ColumnName, SqlDbType.Time)
+
                         End If
 
                         Params(Index).Value = DR(l_DataColumn)
@@ -731,13 +750,14 @@ Public Class SQLClientLayer
                 l_SQL &= "INSERT INTO " & TableName & "(" & Mid(l_SQLFields, 2) & ") OUTPUT INSERTED." & PrimaryKeyName & " INTO @ids VALUES (" & Mid(l_SQLValues, 2) & ")"
                 l_SQL &= "SELECT TOP 1 @param_out=id FROM @ids;"
                 ExecuteSQL(l_SQL, Params)
+                TB.Columns(PrimaryKeyName).ReadOnly = False
                 DR(PrimaryKeyName) = Params(Index).Value
                 RaiseEvent OnExecuteSQL(TableName, Params(Index).Value, Types.SQLExecutionReason.INSERT)
 
                 'UPDATE
             ElseIf OnlyDeleted = False AndAlso DR.RowState = DataRowState.Modified AndAlso PrimaryKeyName <> "" Then
 
-                Dim Params(100) As SqlClient.SqlParameter
+                Dim Params(TB.Columns.Count) As SqlClient.SqlParameter
                 Dim Index As Integer = -1
 
                 For Each Column As DataColumn In TB.Columns
@@ -759,7 +779,8 @@ Public Class SQLClientLayer
 
                     End If
 
-                    If Column.ReadOnly = False Then
+                    ' The key is always a parameter, because the WHERE clause names it.
+                    If Column.ReadOnly = False OrElse PrimaryKeyName.ToLower = Column.ColumnName.ToLower Then
 
                         If PrimaryKeyName.ToLower <> Column.ColumnName.ToLower Then
                             l_SQLFields &= "," & Column.ColumnName & "=" & VarIndicator & Column.ColumnName
@@ -770,7 +791,9 @@ Public Class SQLClientLayer
                         OrElse Column.DataType.Equals(GetType(Short)) _
                         OrElse Column.DataType.Equals(GetType(Integer)) _
                         OrElse Column.DataType.Equals(GetType(Long)) _
-                        OrElse Column.DataType.Equals(GetType(Double)) Then
+                        OrElse Column.DataType.Equals(GetType(Double)) _
+                        OrElse Column.DataType.Equals(GetType(Single)) _
+                        OrElse Column.DataType.Equals(GetType(Byte)) Then
 
                             Params(Index) = New SqlClient.SqlParameter(VarIndicator & Column.ColumnName, SqlDbType.Float)
 
@@ -790,9 +813,18 @@ Public Class SQLClientLayer
 
                             Params(Index) = New SqlClient.SqlParameter(VarIndicator & Column.ColumnName, SqlDbType.Bit)
 
+                        ElseIf Column.DataType.Equals(GetType(Byte())) Then
+
+                            Params(Index) = New SqlClient.SqlParameter(VarIndicator & Column.ColumnName, SqlDbType.Image)
+
+                        ElseIf Column.DataType.Equals(GetType(TimeSpan)) Then
+
+                            Params(Index) = New SqlClient.SqlParameter(VarIndicator & Column.ColumnName, SqlDbType.Time)
+
                         End If
 
-                        Params(Index).Value = DR(Column)
+                        ' The key is matched by the value it had when the row was read.
+                        Params(Index).Value = If(PrimaryKeyName.ToLower = Column.ColumnName.ToLower, DR(Column, DataRowVersion.Original), DR(Column))
 
                     End If
 
@@ -818,6 +850,9 @@ Public Class SQLClientLayer
 
         Next
 
+        For Each DC As DataColumn In TB.Columns
+            DC.ReadOnly = ReadOnlyColumns.Contains(DC)
+        Next
         TB.AcceptChanges()
 
         Return True
@@ -837,6 +872,8 @@ Public Class SQLClientLayer
 
         For Each DR As DataRow In TB.Rows
 
+            ' A deleted row has no values left to insert.
+            If DR.RowState = DataRowState.Deleted Then Continue For
             l_SQL = ""
             l_SQLFields = ""
             l_SQLValues = ""
@@ -856,7 +893,9 @@ Public Class SQLClientLayer
                 OrElse DC.DataType.Equals(GetType(Short)) _
                 OrElse DC.DataType.Equals(GetType(Integer)) _
                 OrElse DC.DataType.Equals(GetType(Long)) _
-                OrElse DC.DataType.Equals(GetType(Double)) Then
+                OrElse DC.DataType.Equals(GetType(Double)) _
+                OrElse DC.DataType.Equals(GetType(Single)) _
+                OrElse DC.DataType.Equals(GetType(Byte)) Then
 
                     l_SQLPArams(Index) = New SqlClient.SqlParameter(ParameterName, SqlDbType.Float)
 
