@@ -75,6 +75,8 @@ Public Class DatabaseModeTests
               Form(Of frmLogin)(Sub(f) LoginAs(f, "signer", "kriva")),
               Answer(DialogResult.OK, Sub(text) Assert.Equal("Nepoznat korisnik / zaporka!", text)),
               Form(Of frmLogin)(Sub(f) LoginAs(f, "Signer", "TAJNA")),
+              Answer(DialogResult.OK, Sub(text) Assert.Equal("Nepoznat korisnik / zaporka!", text)),
+              Form(Of frmLogin)(Sub(f) LoginAs(f, "Signer", "tajna")),
               Form(Of MainForm)(Sub(f)
                                     Assert.Equal("SOLRIFEN", f.Static_FileSystem.Caption)
                                     Assert.Equal("Parnični", f.ONav.SelectedItem.Text)
@@ -185,6 +187,9 @@ Public Class DatabaseModeTests
         Assert.True(FileSystem.mdlFileSystem.FileExists("arhiva", "a.txt"))
         Assert.False(FileSystem.mdlFileSystem.FileExists("arhiva", "nema.txt"))
         Assert.Equal(bytes, FileSystem.mdlFileSystem.FileContent("arhiva", "a.txt").FileContent)
+        Assert.Equal(bytes, FileSystem.mdlFileSystem.GetFile("arhiva", "a.txt"))
+        Assert.True(FileSystem.mdlFileSystem.FileUpload("", "korijen.txt", bytes))
+        Assert.Equal(bytes, FileSystem.mdlFileSystem.FileContent("", "korijen.txt").FileContent)
 
         Assert.True(FileSystem.mdlFileSystem.FileCopy("arhiva", "a.txt", "arhiva", "b.txt"))
         Assert.True(FileSystem.mdlFileSystem.FileRename("arhiva", "b.txt", "c.txt"))
@@ -199,6 +204,10 @@ Public Class DatabaseModeTests
         Assert.Equal(bytes, FileSystem.mdlFileSystem.GetFileStream("arhiva", "a.txt").ToArray())
         Assert.Equal("True", FileSystem.mdlFileSystem.SaveFileToDirectory(bytes, "arhiva", "a.txt"))
         Assert.True(FileSystem.mdlFileSystem.FileExists("arhiva", "a1.txt"))
+        Dim other = Text.Encoding.UTF8.GetBytes("opoziv")
+        Assert.Equal("True", FileSystem.mdlFileSystem.SaveFileToDirectory(other, "arhiva", "a.txt", Overwrite:=True))
+        Assert.Equal(other, FileSystem.mdlFileSystem.GetFile("arhiva", "a.txt"))
+        Assert.False(FileSystem.mdlFileSystem.FileExists("arhiva", "a2.txt"))
 
         Assert.True(FileSystem.mdlFileSystem.FileDelete("arhiva", "a.txt", Nothing))
         Assert.False(FileSystem.mdlFileSystem.FileExists("arhiva", "a.txt"))

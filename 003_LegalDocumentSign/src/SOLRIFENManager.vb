@@ -117,6 +117,8 @@ Public Class SOLRIFENManager
        If Not DMSapi.FolderExists(SOLRIFENClientData, CombinePath(ParentDir, DirectoryName)) Then
            Return DMSapi.CreateFolder(SOLRIFENClientData, CombinePath(ParentDir, DirectoryName))
        End If
+       ' A folder that already exists is there as asked.
+       Return True
    End Function
 
    Public Function DeleteDirectory(ByVal Path As String) As Boolean

@@ -102,7 +102,8 @@ Public Class frmLogin
                 LoginError = "Korisniku nije dozvoljen rad!"
                 Return String.Empty
             End If
-            If Not dtData.Rows(0).Item("password").ToString.ToUpper.Equals(Password.ToUpper) Then
+            ' The user name is found in any letter case; the password must match exactly.
+            If Not dtData.Rows(0).Item("password").ToString.Equals(Password) Then
                 LoginError = "Nepoznat korisnik / zaporka!"
                 Return String.Empty
             End If

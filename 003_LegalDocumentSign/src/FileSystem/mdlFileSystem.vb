@@ -112,8 +112,8 @@ Namespace FileSystem
         End Function
 
         Public Function GetFile(ByVal Path As String, ByVal FileName As String) As Byte()
-            ' This always reads from disk. In SOLRIFEN mode GeneratePath returns Path unchanged, so it
-            ' is read as a local path.
+            ' In SOLRIFEN mode the file is read from the service.
+            If Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.SOLRIFEN Then Return Variables.SOLRIFEN.GetFile(Path, FileName)
             Return ReadFile(GeneratePath(Path) + "\" + FileName)
         End Function
 
@@ -601,9 +601,9 @@ Namespace FileSystem
                             .RelativePath = Path
                         Else
                             ' With an empty Path, the folder part of FileName becomes the relative
-                            ' path. Example: "Cases\a.pdf" gives "Cases".
+                            ' path. Example: "Cases\a.pdf" gives "Cases", and "a.pdf" gives "".
                             Dim sRelPath As String = IO.Path.Combine(Path, FileName)
-                            Dim sPath = Mid(sRelPath, 1, InStrRev(sRelPath, "\") - 1)
+                            Dim sPath = Mid(sRelPath, 1, Math.Max(InStrRev(sRelPath, "\") - 1, 0))
 
                             .RelativePath = sPath
                         End If
@@ -750,8 +750,8 @@ Namespace FileSystem
 
                 If Variables.Config.DatabaseServer.FileSystemModel = Variables.FileSystemModelType.SOLRIFEN Then
                     ' In SOLRIFEN mode the returned value is a combined folder\name. It is passed as
-                    ' the file name with an empty folder.
-                    sTargetPath = SOLRIFENCheckFileExistance(Path, FileName)
+                    ' the file name with an empty folder. Overwrite keeps the given name.
+                    sTargetPath = If(Overwrite, IO.Path.Combine(Path, FileName), SOLRIFENCheckFileExistance(Path, FileName))
 
                     If sTargetPath = "" Then
                         ' The function returns String, so these Boolean results reach the caller
@@ -763,7 +763,7 @@ Namespace FileSystem
                 Else
                     sTargetPath = MakePathString(Path, FileName)
 
-                    sTargetPath = CheckFileExistance(sTargetPath, FileName)
+                    If Not Overwrite Then sTargetPath = CheckFileExistance(sTargetPath, FileName)
 
                     If sTargetPath = "" Then
                         Return False
@@ -941,7 +941,8 @@ Namespace FileSystem
 
                 sPath = LocalPath
 
-                Dim sTempFileName As String = Guid.NewGuid.ToString() + "." + sExt
+                ' Without a file name there is no extension, so the name gets no dot.
+                Dim sTempFileName As String = Guid.NewGuid.ToString() + If(sExt = "", "", "." + sExt)
 
                 If FileName <> "" Then
                     sTempFileName = FileName
