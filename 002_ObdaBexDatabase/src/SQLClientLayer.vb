@@ -923,6 +923,10 @@ Public Class SQLClientLayer
 
                     l_SQLPArams(Index) = New SqlClient.SqlParameter(ParameterName, SqlDbType.Image)
 
+                ElseIf DC.DataType.Equals(GetType(TimeSpan)) Then
+
+                    l_SQLPArams(Index) = New SqlClient.SqlParameter(ParameterName, SqlDbType.Time)
+
                 End If
 
                 Try
