@@ -953,9 +953,7 @@ Public Class AccessLayer
 
                     ' The key column gets no SET entry; its parameter is added after the loop.
                     If Not tbColumn.ReadOnly AndAlso PrimaryKeyName.ToLower <> tbColumn.ColumnName.ToLower Then
-                        If PrimaryKeyName.ToLower <> tbColumn.ColumnName.ToLower Then
-                            sCols &= "," & tbColumn.ColumnName & "=" & ParamPrefix & tbColumn.ColumnName
-                        End If
+                        sCols &= "," & tbColumn.ColumnName & "=" & ParamPrefix & tbColumn.ColumnName
                         ParamCnt += 1
 
                         If tbColumn.DataType.Equals(GetType(Decimal)) OrElse tbColumn.DataType.Equals(GetType(Int16)) _
