@@ -23,7 +23,7 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/8085) 2>/dev/null; then
     nohup mono stubs/SOLRIFEN/bin/Debug/net48/SOLRIFENServer.exe --port 8085 --root "$data/solrifen" --app ldsign --user signer:tajna </dev/null >"$data/solrifen.log" 2>&1 &
 fi
 # server.dat is the file format's DES encryption, with the key and IV the program holds.
-hex() { sed -n "s/.*$1 As String = \"\(.*\)\"/\1/p" 003_LegalDocumentSign/src/Functions.2.vb | base64 -d | od -An -tx1 | tr -d ' \n'; }
+hex() { sed -n "s/.*$1 As String = \"\(.*\)\"/\1/p" 003_LegalDocumentSign/src/Variables.vb | base64 -d | od -An -tx1 | tr -d ' \n'; }
 printf '<connections><connection><guid>6f1c2b7e-0d1a-4c55-9d3e-5a8a4e0c9b11</guid><name>SQL Server stand-in</name><server>127.0.0.1,%s</server><username>lds</username><password>lds</password><catalog>odvjetnik</catalog><path>%s</path></connection></connections>' \
     "${LDS_SQL_PORT:-14330}" "$data/storage" |
     openssl enc -des-cbc -K "$(hex sCryptoKey)" -iv "$(hex sCryptoIV)" -provider legacy -provider default | base64 -w0 > "$program/server.dat"
