@@ -64,7 +64,7 @@ Namespace FileSystem
                 ' Only the Classic model is rooted under FilePath. SOLRIFEN paths go through unchanged
                 ' because the service resolves them.
                 Select Case Variables.Config.DatabaseServer.FileSystemModel
-                    Case Variables.Config.DatabaseServer.FileSystemModel.FILESYSTEM
+                    Case Variables.FileSystemModelType.FILESYSTEM
                         Dim sDatabaseFilePath As String = FilePath
                         Dim sFinalFilePath As String = ""
 
