@@ -31,7 +31,7 @@ Public Class SOLRIFENManager
            settings.ApiRoot = DBNullStr(Url)
            DMSapi = New SOLRIFEN.Helpers.NET.ApiHelper(settings)
            DMSapi.AppID = ApplicationId
-           Dim Id As Guid? = DMSapi.Login(Username, Password, 3)
+           Dim Id As Guid? = DMSapi.Login(Username, Password, HelperForDll.OwnerTypes.User)
            If Not Id.HasValue Then
                Throw New Exception("Pogrešan korisnik/lozinka/applicija za SOLRIFEN. Provjerite postavke.")
            End If
@@ -313,7 +313,7 @@ Public Class SOLRIFENManager
                End Select
 
            Catch ex As Exception
-               MsgBox("tu sam " & ex.Message.ToString)
+               MsgBox("tu sam " & ex.Message)
 
            End Try
        End If
