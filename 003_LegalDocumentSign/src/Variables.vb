@@ -210,15 +210,15 @@ Public Class DatabaseServerViewModel
 
 			Dim xd As XmlDocument = New XmlDocument()
 			xd.LoadXml(_XML)
-			Dim Connectionnml As XmlNode = xd.SelectSingleNode("connection")
-			If Not Connectionnml Is Nothing Then
-				FilePath = ExtractNodeText(Connectionnml, "path", "")
-				Server = ExtractNodeText(Connectionnml, "server", "")
-				UserName = ExtractNodeText(Connectionnml, "username", "")
-				Password = ExtractNodeText(Connectionnml, "password", "")
+			Dim ConnectionNode As XmlNode = xd.SelectSingleNode("connection")
+			If Not ConnectionNode Is Nothing Then
+				FilePath = ExtractNodeText(ConnectionNode, "path", "")
+				Server = ExtractNodeText(ConnectionNode, "server", "")
+				UserName = ExtractNodeText(ConnectionNode, "username", "")
+				Password = ExtractNodeText(ConnectionNode, "password", "")
 				' A blank or whitespace-only catalog falls back to "odvjetnik", the same as the
 				' property default.
-				Catalog = Trim(ExtractNodeText(Connectionnml, "catalog", ""))
+				Catalog = Trim(ExtractNodeText(ConnectionNode, "catalog", ""))
 				If Catalog = "" Then Catalog = "odvjetnik"
 			End If
 		End Set
