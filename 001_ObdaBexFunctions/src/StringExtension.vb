@@ -70,25 +70,25 @@ Public Module StringExtension
     End Function
     Public Function GetSingleRegexResult(ByVal Source As String, ByVal RegexString As String, Optional ByVal GroupIndex As Integer = 0 _
                                          , Optional ByRef Position As Integer = 0) As String
-        Dim Ret As String, RegExpParis As Match = Nothing, RegexpObject As New Text.RegularExpressions.Regex(RegexString)
-        RegExpParis = RegexpObject.Match(Source)
+        Dim Ret As String, RegexMatch As Match = Nothing, RegexpObject As New Text.RegularExpressions.Regex(RegexString)
+        RegexMatch = RegexpObject.Match(Source)
         ' With no match, the group is empty and Position is 0, the same as a match at the start.
-        Position = RegExpParis.Groups(GroupIndex).Index
-        Ret = RegExpParis.Groups(GroupIndex).Value
+        Position = RegexMatch.Groups(GroupIndex).Index
+        Ret = RegexMatch.Groups(GroupIndex).Value
         Return Ret
     End Function
     Public Function GetRegexResult(ByVal Source As String, ByVal RegexString As String, Optional ByVal GroupIndex As Integer = 0 _
                                     , Optional ByRef Positions As Integer() = Nothing) As String()
-        Dim RegExpParis As Match = Nothing, RegexpObject As New Text.RegularExpressions.Regex(RegexString), RetArr As String() = Nothing, RetPos As Integer() = Nothing, NextIndex = 0
+        Dim RegexMatch As Match = Nothing, RegexpObject As New Text.RegularExpressions.Regex(RegexString), RetArr As String() = Nothing, RetPos As Integer() = Nothing, NextIndex = 0
 
-        RegExpParis = RegexpObject.Match(Source)
+        RegexMatch = RegexpObject.Match(Source)
         ' With no match, both the result and Positions stay Nothing rather than empty arrays.
-        Do While RegExpParis.Success
+        Do While RegexMatch.Success
             ReDim Preserve RetArr(NextIndex), RetPos(NextIndex)
-            RetArr(NextIndex) = RegExpParis.Groups(GroupIndex).Value
-            RetPos(NextIndex) = RegExpParis.Groups(GroupIndex).Index
+            RetArr(NextIndex) = RegexMatch.Groups(GroupIndex).Value
+            RetPos(NextIndex) = RegexMatch.Groups(GroupIndex).Index
             NextIndex += 1
-            RegExpParis = RegExpParis.NextMatch()
+            RegexMatch = RegexMatch.NextMatch()
         Loop
         Positions = RetPos
         Return RetArr
