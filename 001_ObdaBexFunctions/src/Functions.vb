@@ -165,7 +165,6 @@ Public Module Functions
 	''' <returns>Tekst</returns>
 	''' <remarks></remarks>
 	Public Function FromNumber(ByVal tNumber As Double) As String
-		tNumber.ToString.Replace(",", ".")
 		' ToString uses the current culture, so a comma decimal separator is swapped for a
 		' dot. Example: 1.5 on a culture that writes "1,5" returns "1.5".
 		Return tNumber.ToString.Replace(",", ".")
@@ -1922,8 +1921,6 @@ Public Module Functions
 	''' <remarks></remarks>
 	Public Function CopyDataRow(ByRef row As DataRow, ByRef TargetTable As DataTable) As DataRow
 
-		Dim values_ As Object() = New Object(row.Table.Columns.Count - 1) {}
-
 		Dim ntb As DataRow = TargetTable.NewRow
 
 		For Each tCol As DataColumn In row.Table.Columns
@@ -2429,7 +2426,6 @@ Public Module Functions
 			' Calls the non-public CreateControl(Boolean) with True, which creates the window
 			' handle even for controls that are not visible.
 			Dim mi As Reflection.MethodInfo = c.GetType().GetMethod("CreateControl", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
-			mi.GetParameters()
 			mi.Invoke(c, New Object() {True})
 		Next
 	End Sub
@@ -2463,7 +2459,6 @@ Public Module Functions
 	''' <param name="CompressedBytes">Kompresirani array bajtova</param>
 	''' <returns>Dekompresirani array bajtova</returns>
 	Public Function DecompressBytes(ByVal CompressedBytes As Byte()) As Byte()
-		Dim counter As Integer = 0
 		Dim totalCount As Integer = 0
 		Dim xs As System.IO.Compression.GZipStream = Nothing
 		Dim ms As New MemoryStream(CompressedBytes)
@@ -2479,7 +2474,6 @@ Public Module Functions
 			If i = 0 Then
 				Exit Do
 			End If
-			counter += i
 			totalCount += i
 		Loop
 		xs.Close()
