@@ -577,7 +577,6 @@ Namespace FileSystem
                 ' Path\FileName.
                 Dim Files As FileInfo() = DirectoryInfo.GetFiles(FileName)
                 Dim FileList As New FileInformation
-                Dim FileCounter As Integer
 
                 ' A missing file gives Nothing, not an exception. Callers such as SOLRIFENOpenFile and
                 ' DownloadFileLocal depend on checking for that.
@@ -608,8 +607,6 @@ Namespace FileSystem
                             .RelativePath = sPath
                         End If
                     End With
-
-                    FileCounter += 1
 
                     Return FileList
                 End If
@@ -842,8 +839,6 @@ Namespace FileSystem
         End Function
 
         Public Function SOLRIFENUploadFile(ByVal SourceFile As String, ByVal DestinationPath As String, ByVal DestinationFile As String) As Boolean
-            Dim sourceFileInfo = New FileInfo(SourceFile)
-
             Dim sDestPath As String = SOLRIFENCheckFileExistance(DestinationPath, DestinationFile)
 
             If sDestPath = "" Then Return False
@@ -1033,8 +1028,6 @@ Namespace FileSystem
 
             If fileInfo Is Nothing Then Return String.Empty
 
-            Dim sPath As String = mdlFileSystem.GeneratePath(fileInfo.FilePath)
-
             ' The local copy goes to the user data folder, under NewFileName when it is given.
             Dim sLocalFilePath As String = Path.Combine(Variables.Config.UserDataPath, fileInfo.Name)
 
@@ -1050,8 +1043,6 @@ Namespace FileSystem
             If File.Exists(sLocalFilePath) Then
                 File.Delete(sLocalFilePath)
             End If
-
-            If NewFileName = "" Then NewFileName = fileInfo.Name
 
             SaveFileStream(sLocalFilePath, fileInfo.FileContent)
 
