@@ -53,19 +53,19 @@ Public Class frmTransactionManagerProperty
 		tvFormat.Columns.Add("id", GetType(Int16))
 		tvFormat.Columns.Add("naziv", GetType(String))
 
-		tvFormatRow(0) = 0
+		tvFormatRow(0) = TransactionManager.DataFormatting.None
 		tvFormatRow(1) = "None"
 		tvFormat.Rows.Add(tvFormatRow)
-		tvFormatRow(0) = 1
+		tvFormatRow(0) = TransactionManager.DataFormatting.DateTime
 		tvFormatRow(1) = "DateTime"
 		tvFormat.Rows.Add(tvFormatRow)
-		tvFormatRow(0) = 2
+		tvFormatRow(0) = TransactionManager.DataFormatting.Numeric
 		tvFormatRow(1) = "Numeric"
 		tvFormat.Rows.Add(tvFormatRow)
-		tvFormatRow(0) = 3
+		tvFormatRow(0) = TransactionManager.DataFormatting.Boolean
 		tvFormatRow(1) = "Boolean"
 		tvFormat.Rows.Add(tvFormatRow)
-		tvFormatRow(0) = 4
+		tvFormatRow(0) = TransactionManager.DataFormatting.Guid
 		tvFormatRow(1) = "Guid"
 		tvFormat.Rows.Add(tvFormatRow)
 
