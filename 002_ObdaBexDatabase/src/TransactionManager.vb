@@ -404,7 +404,6 @@ Public Class TransactionManager
     End Sub
 
     Private Function GetSelectedComponent() As IComponent
-        Dim txt As String = String.Empty
         Dim items(SelectionService.GetSelectedComponents.Count - 1) As Object
 
         SelectionService.GetSelectedComponents.CopyTo(items, 0)
@@ -616,7 +615,7 @@ Public Class TransactionManager
                     If oTmp Is Nothing OrElse TypeOf oTmp Is DBNull Then
                         _PrimaryKeyValue = ""
                     Else
-                        _PrimaryKeyValue = _tmSQLAD.InsertCommand.Parameters(Common.GetParameterPrefix & "param_out").Value.ToString()
+                        _PrimaryKeyValue = oTmp.ToString()
                     End If
                     Common.RaiseOnExecuteSQLEvent(TableViewName, oTmp, SQLExecutionReason.INSERT)
                 Else
